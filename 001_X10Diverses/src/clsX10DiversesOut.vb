@@ -152,6 +152,9 @@ Public Class clsX10DiversesOut
                 TheAction.AdditionalInformation = ""
                 TheAction.Description = "Nichts unternehmen"
                 Return True
+            Case 3
+                TheAction.Description = "Soundwiedergabe stoppen"
+                Return True
             Case 1, 2
                 'Soundfile
                 Dim dialog As New OpenFileDialog

@@ -24,6 +24,12 @@ Public Module TestHost
     ''' <summary>Runs Body on the one thread that owns every window of the test run, as the program's UI thread does.</summary>
     Public Sub OnUi(ByVal Body As Action)
         If UiControl Is Nothing Then
+            ' The tests name plug-in classes; they resolve to the copies the host loads from Plugins.
+            AddHandler AppDomain.CurrentDomain.AssemblyResolve,
+                Function(sender, e)
+                    Dim file As String = IO.Path.Combine(InstallDir, "Plugins", New Reflection.AssemblyName(e.Name).Name & ".dll")
+                    Return If(IO.File.Exists(file), Reflection.Assembly.LoadFrom(file), Nothing)
+                End Function
             Dim ready As New Threading.ManualResetEvent(False)
             Dim t As New Threading.Thread(
                 Sub()

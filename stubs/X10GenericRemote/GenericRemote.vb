@@ -14,7 +14,6 @@ Public Enum GRButtons
     Number7
     Number8
     Number9
-    Num0 = Number0
     OK
     Enter
     Delete
@@ -60,6 +59,7 @@ Public Enum GRButtons
     Zielfernbedienung4
     Zielfernbedienung6
     Zielfernbedienung9
+    Num0 = Number0
 End Enum
 
 ''' <summary>A press is one event, read under four names.</summary>

@@ -55,7 +55,8 @@ static int title_equals(Display *d, Window w, const char *title)
     return equal;
 }
 
-/* The top-level X11 window whose title equals the given title, else 0. */
+/* The shown top-level X11 window whose title equals the given title, else 0. Mono keeps the X
+ * window of a closed form unmapped for a while; that one is not a match. */
 int FindWindow(const char *class_name, const char *title)
 {
     Display *d = get_display();
@@ -64,9 +65,12 @@ int FindWindow(const char *class_name, const char *title)
     if (!d || !title)
         return 0;
     if (XQueryTree(d, DefaultRootWindow(d), &root, &parent, &children, &count)) {
-        for (i = 0; i < count && !found; i++)
-            if (title_equals(d, children[i], title))
+        for (i = 0; i < count && !found; i++) {
+            XWindowAttributes attributes;
+            if (XGetWindowAttributes(d, children[i], &attributes) && attributes.map_state == IsViewable
+                && title_equals(d, children[i], title))
                 found = children[i];
+        }
         if (children)
             XFree(children);
     }
@@ -85,7 +89,10 @@ int SetForegroundWindow(void *window)
     return 1;
 }
 
-/* An XTest key press, or release when flag 2 (KEYEVENTF_KEYUP) is set. */
+/* An XTest key press, or release when flag 2 (KEYEVENTF_KEYUP) is set. The X server generates it
+ * 100 ms later, so that it reaches the window's own message loop: the callers run
+ * Application.DoEvents at once, which under Mono dispatches a key without dialog-key handling, so
+ * Enter would not press the focused button there. */
 void keybd_event(unsigned char vk, unsigned char scan, int flags, int extra)
 {
     Display *d = get_display();
@@ -101,7 +108,7 @@ void keybd_event(unsigned char vk, unsigned char scan, int flags, int extra)
     }
     if (!d)
         return;
-    XTestFakeKeyEvent(d, XKeysymToKeycode(d, sym), (flags & 2) == 0, CurrentTime);
+    XTestFakeKeyEvent(d, XKeysymToKeycode(d, sym), (flags & 2) == 0, 100);
     XFlush(d);
 }
 

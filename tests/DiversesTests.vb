@@ -176,12 +176,12 @@ Public Class DiversesTests
                  Assert.Equal("Sound Abspielen: klang.wav", LastAction.Description)
                  Run("new 17 2", Picking(wav))
                  Run("new 17 3")
-                 Dim mci As String = CaptureNativeError(Sub() Run("run"))
+                 Dim mci As String = CaptureNative(2, Sub() Run("run"))
                  Assert.Equal("MCI: close X10RecNet" & vbLf & "MCI: open " & wav & " type MPEGVideo alias X10RecNet" & vbLf & "MCI: play X10RecNet from 0" & vbLf &
                               "MCI: close X10RecNet" & vbLf & "MCI: open " & wav & " type MPEGVideo alias X10RecNet" & vbLf & "MCI: play X10RecNet repeat from 0" & vbLf &
                               "MCI: close X10RecNet" & vbLf, mci)
                  Dim diverses As X10Interfaces.IPlugin = Host.FindPlugin(17)
-                 Assert.Equal("MCI: close X10RecNet" & vbLf, CaptureNativeError(Sub() diverses.UnloadPlugin()))
+                 Assert.Equal("MCI: close X10RecNet" & vbLf, CaptureNative(2, Sub() diverses.UnloadPlugin()))
                  diverses.LoadPlugin(Host)
              End Sub)
     End Sub

@@ -73,19 +73,26 @@ Public Module TestHost
     <DllImport("libc", CharSet:=CharSet.Ansi)> Private Function open(ByVal path As String, ByVal flags As Integer, ByVal mode As Integer) As Integer
     End Function
 
-    ''' <summary>Runs Command with the native standard error (where the Windows-DLL stand-in writes) captured.</summary>
-    Public Function CaptureNativeError(ByVal Command As Action) As String
+    ''' <summary>
+    ''' Runs Command with a native file descriptor (2: where the Windows-DLL stand-in writes; 1: what a
+    ''' started program inherits) going to a file, and returns the file's text once it holds WaitFor.
+    ''' </summary>
+    Public Function CaptureNative(ByVal Fd As Integer, ByVal Command As Action, Optional ByVal WaitFor As String = "") As String
         Dim file As String = IO.Path.GetTempFileName()
-        Dim saved As Integer = dup(2)
-        Dim fd As Integer = open(file, &H241, &H1B6) ' O_WRONLY|O_CREAT|O_TRUNC
-        dup2(fd, 2)
-        close(fd)
+        Dim saved As Integer = dup(Fd)
+        Dim target As Integer = open(file, &H241, &H1B6) ' O_WRONLY|O_CREAT|O_TRUNC
+        dup2(target, Fd)
+        close(target)
         Try
             Command()
         Finally
-            dup2(saved, 2)
+            dup2(saved, Fd)
             close(saved)
         End Try
+        For i As Integer = 1 To 100
+            If IO.File.ReadAllText(file).Contains(WaitFor) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
         Return IO.File.ReadAllText(file)
     End Function
 
@@ -97,9 +104,11 @@ Public Module TestHost
         AddHandler timer.Tick,
             Sub()
                 For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                    If f.Visible AndAlso Not known.Contains(f) AndAlso queue.Count > 0 Then
+                    If f.Visible AndAlso f.Modal AndAlso Not known.Contains(f) AndAlso queue.Count > 0 Then
                         known.Add(f)
-                        queue.Dequeue()(f)
+                        ' Posted, so that a dialog the answer opens is answered by the next tick.
+                        Dim answer As Action(Of Form) = queue.Dequeue()
+                        f.BeginInvoke(answer, f)
                     End If
                 Next
             End Sub
@@ -124,8 +133,26 @@ Public Module TestHost
         Return Sub(f) ClickButton(f, ButtonText)
     End Function
 
+    ''' <summary>The text of a message box.</summary>
+    Public Function BoxText(ByVal f As Form) As String
+        Return CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
+    End Function
+
+    ''' <summary>Notes the message box's text in Seen and clicks its button with that text.</summary>
+    Public Function Noting(ByVal Seen As List(Of String), ByVal ButtonText As String) As Action(Of Form)
+        Return Sub(f)
+                   Seen.Add(BoxText(f))
+                   ClickButton(f, ButtonText)
+               End Sub
+    End Function
+
     Public Sub ClickButton(ByVal f As Form, ByVal ButtonText As String)
-        FindControls(Of Button)(f).First(Function(b) b.Text.Replace("&", "") = ButtonText).PerformClick()
+        ClickOn(FindControls(Of Button)(f).First(Function(b) b.Text.Replace("&", "") = ButtonText))
+    End Sub
+
+    ''' <summary>A click on the button. (Under Mono, PerformClick does nothing on a form that was shown before ShowDialog.)</summary>
+    Public Sub ClickOn(ByVal b As Button)
+        GetType(Button).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {EventArgs.Empty})
     End Sub
 
     Public Function FindControls(Of T As Control)(ByVal Parent As Control) As List(Of T)

@@ -4,6 +4,17 @@
 Module modMain
     <STAThread()>
     Sub Main(ByVal args() As String)
+        ' Started by the Updater with a Windows path ("folder\X10Receiver.NET.exe"), Mono takes the
+        ' folder before the last "/" as the application base; the program's assemblies lie beside it.
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve,
+            Function(sender, e)
+                Dim file As String = IO.Path.Combine(Application.StartupPath, New Reflection.AssemblyName(e.Name).Name & ".dll")
+                Return If(IO.File.Exists(file), Reflection.Assembly.LoadFrom(file), Nothing)
+            End Function
+        Run(args)
+    End Sub
+
+    Private Sub Run(ByVal args() As String)
         Console.WriteLine("X10Receiver.NET gestartet " & String.Join(" ", args))
         Dim host As New clsHost(Application.StartupPath)
         host.LoadPlugins()

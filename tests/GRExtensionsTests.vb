@@ -5,6 +5,10 @@ Imports X10GRExtensions
 
 ''' <summary>The jobs of X10GRExtensions, through the host and simulated remote presses.</summary>
 Public Class GRExtensionsTests
+    Public Sub New()
+        ResolvePluginsFromInstall()
+    End Sub
+
     Private Shared Sub Press(ByVal Button As GRButtons, Optional ByVal State As ButtonState = ButtonState.Pressed)
         Console.WriteLine("Antwort: " & clsGenericRemote.ButtonPressed(1, Button, State))
     End Sub
@@ -52,6 +56,301 @@ Public Class GRExtensionsTests
                  Dim refused As String = Capture(Sub() Answering(Sub() clsGetMsgBox.GetMsgBox("Frage", "Testbox", MessageBoxButtons.OK, MessageBoxIcon.None, Sub(r)
                                                                                                                                                             End Sub), Pressing(GRButtons.Delete, GRButtons.OK)))
                  Assert.Contains("Diese Taste ist nicht erlaubt, nur OK!", refused)
+             End Sub)
+    End Sub
+
+    Private Shared ReadOnly SettingsDir As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "X10Receiver.NET")
+
+    ''' <summary>Exactly the definition lists a.x10Rec and b.x10Rec in the settings folder.</summary>
+    Private Shared Sub TwoDefinitionLists()
+        IO.Directory.CreateDirectory(SettingsDir)
+        For Each f As String In IO.Directory.GetFiles(SettingsDir, "*.x10Rec")
+            IO.File.Delete(f)
+        Next
+        IO.File.WriteAllText(IO.Path.Combine(SettingsDir, "a.x10Rec"), "")
+        IO.File.WriteAllText(IO.Path.Combine(SettingsDir, "b.x10Rec"), "")
+    End Sub
+
+    Private Shared Function Open(Of T As Form)() As T
+        Return Application.OpenForms.OfType(Of T)().Last()
+    End Function
+
+    <Fact>
+    Public Sub DefinitionListWindowOpensTheChosenList()
+        OnUi(Sub()
+                 TwoDefinitionLists()
+                 Host.Command("clear")
+                 Run("new 73 0")
+                 Run("run")
+                 Dim output As String = Capture(Sub()
+                                                    Press(GRButtons.ChDwn)
+                                                    Press(GRButtons.ChDwn)
+                                                    Press(GRButtons.Enter)
+                                                End Sub)
+                 Assert.Contains("Definitionsliste geöffnet: b.x10Rec", output)
+                 Run("run")
+                 Capture(Sub() Press(GRButtons.PWR))
+                 Assert.Empty(Application.OpenForms.OfType(Of frmDefListÖffnen)().Where(Function(f) f.Visible))
+                 For Each f As String In IO.Directory.GetFiles(SettingsDir, "*.x10Rec")
+                     IO.File.Delete(f)
+                 Next
+                 Assert.Contains("Konnte vorhandene DefListen nicht einlesen", Run("run"))
+                 Assert.Contains("Konnte vorhandene DefListen nicht einlesen", Run("run"))
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OnScreenMenuOpensThePickedList()
+        OnUi(Sub()
+                 TwoDefinitionLists()
+                 Host.Command("clear")
+                 Run("new 73 1")
+                 Run("run")
+                 Assert.Contains("Definitionsliste geöffnet: b.x10Rec", Capture(Sub() Press(GRButtons.Number2)))
+                 Run("run")
+                 Assert.Contains("Definitionsliste geöffnet: b.x10Rec", Capture(Sub()
+                                                                                 Press(GRButtons.Up)
+                                                                                 Press(GRButtons.Enter)
+                                                                             End Sub))
+                 Pump(600)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OnScreenMenuSelectionWrapsAndIgnoresEntriesPastTheEnd()
+        OnUi(Sub()
+                 Host()
+                 Dim chosen As New List(Of Integer)
+                 Dim menu As New frmOSMenu({"eins", "zwei", "drei"}, Color.Red, Color.Yellow, Sub(i) chosen.Add(i), Nothing)
+                 menu.SelPrev()
+                 Assert.Equal(2, menu.SelInd)
+                 menu.SelNext()
+                 Assert.Equal(0, menu.SelInd)
+                 menu.SetSelInd(1)
+                 Press(GRButtons.Num0)
+                 Assert.Equal({1}, chosen)
+                 Pump(600)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SmsKeyboardCyclesLettersAndCaseModes()
+        OnUi(Sub()
+                 Host.Command("clear")
+                 Run("new 73 2", Clicking("Yes"))
+                 Assert.Equal("1", Host.Actions(0).AdditionalInformation)
+                 Dim shown As String = Run("run") & Capture(Sub()
+                                                                Press(GRButtons.Pvr)          ' Abc: the next letter only is upper case
+                                                                Press(GRButtons.Number2)
+                                                                Press(GRButtons.Number2)
+                                                                Press(GRButtons.Number3)      ' commits "B", starts "d"
+                                                                Press(GRButtons.Number4)
+                                                                For i As Integer = 1 To 4
+                                                                    Press(GRButtons.Number4)  ' "ghi4" wraps to "g"
+                                                                Next
+                                                                Press(GRButtons.Pvr)          ' the pending letter alone changes case
+                                                                Pump(1500)
+                                                                Press(GRButtons.Pvr)
+                                                                Press(GRButtons.Pvr)          ' ABC
+                                                                Press(GRButtons.Number5)
+                                                                Pump(1500)
+                                                                Press(GRButtons.DoubleSkipPlus) ' Enter ends it
+                                                            End Sub)
+                 Dim lines As String() = shown.Replace(vbCr, "").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Where(Function(l) Not l.StartsWith("Antwort")).ToArray()
+                 Assert.Equal({"Aktion: SMSTastatur mit Autodeaktivieren", "SMSTastatur aktiviert", "abc ==> Abc", "A", "B", "d", "g", "h", "i", "4", "g", "g ==> G", " ",
+                               "abc ==> Abc", "Abc ==> ABC", "J", " ", "SMSTastatur deaktiviert"}, lines)
+                 Assert.False(clsGenericRemote.ButtonPressed(1, GRButtons.Number2, ButtonState.Pressed))
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ReplacerSwapsNumberAndMessageServicesBySettingsAndStoresItsOptions()
+        OnUi(Sub()
+                 Dim replacer As IPlugin = Host.FindPlugin(401)
+                 Dim old As String() = {Settings.Setting("GRNummernEingabe"), Settings.Setting("GRMsgBoxErsatz")}
+                 Try
+                     Settings.Setting("GRNummernEingabe") = "1"
+                     replacer.LoadPlugin(Host)
+                     Assert.Equal(GetType(frmGetNumber), modExchange.GetNumber.Method.DeclaringType)
+                     Run("options 401", Sub(f)
+                                            Assert.Equal(1, CType(f, frmOptions1).cboNummernEingabe.SelectedIndex)
+                                            Assert.True(CType(f, frmOptions1).chkMsgBoxErsatz.Checked)
+                                            CType(f, frmOptions1).cboNummernEingabe.SelectedIndex = 2
+                                            CType(f, frmOptions1).chkMsgBoxErsatz.Checked = False
+                                            f.Close()
+                                        End Sub)
+                     Assert.Equal("2", Settings.Setting("GRNummernEingabe"))
+                     Assert.Equal("0", Settings.Setting("GRMsgBoxErsatz"))
+                     replacer.LoadPlugin(Host)
+                     Assert.Equal(GetType(clsGetNumber), modExchange.GetNumber.Method.DeclaringType)
+                 Finally
+                     Settings.Setting("GRNummernEingabe") = If(old(0), "2")
+                     Settings.Setting("GRMsgBoxErsatz") = If(old(1), "1")
+                     replacer.LoadPlugin(Host)
+                 End Try
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub NumberEntryOnTheInfoDisplay()
+        OnUi(Sub()
+                 Host()
+                 Dim numbers As New List(Of Integer)
+                 Dim shown As String = Capture(Sub()
+                                                   clsGetNumber.GetNumber("Kanal", "", Sub(n) numbers.Add(n))
+                                                   For Each b As GRButtons In {GRButtons.Number1, GRButtons.Number2, GRButtons.Up, GRButtons.Up, GRButtons.Down, GRButtons.Info, GRButtons.OK}
+                                                       Press(b)
+                                                   Next
+                                                   clsGetNumber.GetNumber("Kanal", "", Sub(n) numbers.Add(n))
+                                                   For i As Integer = 1 To 11
+                                                       Press(GRButtons.Number9)
+                                                   Next
+                                                   Press(GRButtons.OK)
+                                                   clsGetNumber.GetNumber("Kanal", "", Sub(n) numbers.Add(n))
+                                                   Press(GRButtons.RewindStill)
+                                               End Sub)
+                 Assert.Equal({1}, numbers)
+                 Assert.Contains("Kanal: 12_", shown)
+                 Assert.Contains("Kanal: 14_", shown)
+                 Assert.Contains("Zu lange Zahl!", shown)
+                 Assert.False(clsGenericRemote.ButtonPressed(1, GRButtons.OK, ButtonState.Pressed))
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub NumberEntryInTheWindow()
+        OnUi(Sub()
+                 Host()
+                 Dim numbers As New List(Of Integer)
+                 frmGetNumber.GetNumber("Kanal", "7", Sub(n) numbers.Add(n))
+                 Dim f As frmGetNumber = Open(Of frmGetNumber)()
+                 Assert.Equal("Kanal", f.Text)
+                 For Each b As GRButtons In {GRButtons.Number2, GRButtons.Links, GRButtons.Rechts, GRButtons.Rechts, GRButtons.Ced, GRButtons.Number5}
+                     Press(b)
+                 Next
+                 Assert.Equal("75", f.txtNumber.Text)
+                 Press(GRButtons.Play)
+                 Assert.Equal({75}, numbers)
+                 frmGetNumber.GetNumber("Kanal", "", Sub(n) numbers.Add(n))
+                 Press(GRButtons.Rewind)
+                 Assert.Equal({75}, numbers)
+                 Assert.False(clsGenericRemote.ButtonPressed(1, GRButtons.Play, ButtonState.Pressed))
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OnScreenMenuHandlerExecutesTheChosenAction()
+        OnUi(Sub()
+                 Host.Command("clear")
+                 Run("new 17 0")
+                 Run("new 17 8")
+                 ' The colours as the set-up stores them (Mono's colour dialog does not close on its OK).
+                 Host.Handler = New StrucOutputHandler With {.PluginID = 222, .AdditionalInformation = Color.Black.ToArgb() & "&" & Color.Yellow.ToArgb()}
+                 Run("handle")
+                 Dim menu As frmOSMenu = Open(Of frmOSMenu)()
+                 Assert.Equal({"Nichts unternehmen", "Prozess 50 ms anhalten (Kurz warten)"}, menu.Controls.OfType(Of Label)().Select(Function(l) l.Text))
+                 Assert.Equal(Color.Black.ToArgb(), menu.Controls(0).ForeColor.ToArgb())
+                 Dim output As String = Capture(Sub() Press(GRButtons.Number2))
+                 Assert.Contains("Aktion: Prozess 50 ms anhalten (Kurz warten)", output)
+                 Assert.DoesNotContain("Aktion: Nichts", output)
+                 Pump(600)
+             End Sub)
+    End Sub
+    <Fact>
+    Public Sub OptionsWindowStoresTheReleaseTimeAndOpensItsTools()
+        OnUi(Sub()
+                 Dim old As String = Settings.Setting("SMSTastaturReleaseTime")
+                 Dim seen As New List(Of String)
+                 Try
+                     Run("options 73")
+                     Dim f As frmOptions = Open(Of frmOptions)()
+                     f.numSMSTastaturReleaseTime.Value = 900
+                     Assert.Equal("900", Settings.Setting("SMSTastaturReleaseTime"))
+                     Answering(Sub() ClickOn(f.cmdOldFBPluginImport), Noting(seen, "OK"))
+                     Assert.StartsWith("Das Plugin ""402""", seen.Single())
+                     Dim replacerOptions As Boolean
+                     Answering(Sub() ClickOn(f.cmdGNMBConfig), Sub(o)
+                                                                   replacerOptions = TypeOf o Is frmOptions1
+                                                                   o.Close()
+                                                               End Sub)
+                     Assert.True(replacerOptions)
+                     f.Close()
+                     Run("options 73")
+                     Assert.Equal(900D, Open(Of frmOptions)().numSMSTastaturReleaseTime.Value)
+                     ClickOn(Open(Of frmOptions)().cmdFastConfig)
+                     Dim fast As frmFastConfig = Open(Of frmFastConfig)()
+                     Assert.True(fast.Visible)
+                     Assert.Empty(Application.OpenForms.OfType(Of frmOptions)().Where(Function(o) o.Visible))
+                     ClickOn(fast.OK_Button)
+                 Finally
+                     Settings.Setting("SMSTastaturReleaseTime") = If(old, "750")
+                 End Try
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FastConfigurationBindsEachActionToAPressedButton()
+        OnUi(Sub()
+                 Host.Definitions.Clear()
+                 Dim fast As New frmFastConfig
+                 fast.Show()
+                 Assert.Equal("GRExtensions/Andere Definitionsliste öffnen (Fenster)", fast.lblAct.Text)
+                 Dim defs As String = Capture(Sub()
+                                                  Press(GRButtons.Number1)        ' swallowed
+                                                  Press(GRButtons.Number2)
+                                                  fast.chkForAllFBs.Checked = True
+                                                  fast.optHalten.Checked = True
+                                                  Press(GRButtons.Number3)
+                                              End Sub)
+                 Assert.Equal(2, Host.Definitions.Count)
+                 Assert.Contains("Definition 0: Fernbedienung 1: Number2 (0) ==> Andere Definitionsliste öffnen (Fenster)", defs)
+                 Assert.Contains("Definition 1: Alle Fernbedienungen: Number3 (1) ==> Andere Definitionsliste öffnen (OSMenu)", defs)
+                 ClickOn(fast.cmdSkipPlugin)
+                 Assert.Equal("Diverses/Nichts unternehmen", fast.lblAct.Text)
+                 ClickOn(fast.cmdZurück)
+                 Assert.Equal("Diverses/Nichts unternehmen", fast.lblAct.Text)
+                 Answering(Sub() ClickOn(fast.cmdOutHandler), Typing("207"), Typing("Sicher?"))
+                 Assert.Equal("Outputhandler einstellen (aktuell: ID207)", fast.cmdOutHandler.Text)
+                 Assert.Contains("[Ausgabehandler 207]", Capture(Sub() Press(GRButtons.Number4)))
+                 ClickOn(fast.cmdSkip)
+                 Assert.Equal("Diverses/Sound abspielen (Loop)", fast.lblAct.Text)
+                 ClickOn(fast.cmdZurück)
+                 Assert.Equal("Diverses/Sound abspielen", fast.lblAct.Text)
+                 ClickOn(fast.OK_Button)
+                 Assert.False(clsGenericRemote.ButtonPressed(1, GRButtons.Number5, ButtonState.Pressed))
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DefinitionTransformerMovesCheckedDefinitionsToTheChosenRemote()
+        OnUi(Sub()
+                 Host.Definitions.Clear()
+                 For Each plugin As Integer In {29, 5}
+                     Dim d As New StrucDefinition With {.Input = New StrucEvent With {.PluginID = plugin}, .Output = New clsActionCollection}
+                     clsGenericRemote.SetEventProperties(d.Input, 1, GRButtons.Number5)
+                     d.Output.Add(New StrucAction With {.PluginID = 17, .Description = "Nichts unternehmen"})
+                     Host.Definitions.Add(d)
+                 Next
+                 Run("options 73")
+                 Dim listed As New List(Of String)
+                 Dim output As String = Capture(Sub() Answering(Sub() ClickOn(Open(Of frmOptions)().cmdManipulateDefinitions),
+                    Sub(f)
+                        Dim t As frmDefinitionTransformer = CType(f, frmDefinitionTransformer)
+                        ClickOn(t.cmdZielfernbedienung)
+                        listed.Add(t.lblFB.Text)
+                        ClickOn(t.cmdAll)
+                        ClickOn(t.OK_Button)
+                        listed.AddRange(t.lstDefinitions.Items.Cast(Of Object)().Select(Function(i) i.ToString()))
+                        ClickOn(t.Cancel_Button)
+                    End Sub,
+                    Sub(d)
+                        CType(d, dlgChooseRemote).lstRemotes.SelectedIndex = 2
+                        ClickButton(d, "OK")
+                    End Sub))
+                 Open(Of frmOptions)().Close()
+                 Assert.Equal({"Fernbedienung 2", "Fernbedienung 2: Number5 (0) ==> Nichts unternehmen"}, listed)
+                 Assert.Contains("Definition 0: Fernbedienung 2: Number5 (0) ==> Nichts unternehmen", output)
+                 Assert.Contains("Definition 1: Fernbedienung 1: Number5 (0) ==> Nichts unternehmen", output)
              End Sub)
     End Sub
 End Class

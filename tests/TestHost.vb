@@ -21,15 +21,22 @@ Public Module TestHost
         Return mHost
     End Function
 
+    Private Resolving As Boolean
+
+    ''' <summary>The tests name plug-in classes: they resolve to the copies the host loads from Plugins.</summary>
+    Public Sub ResolvePluginsFromInstall()
+        If Resolving Then Return
+        Resolving = True
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve,
+            Function(sender, e)
+                Dim file As String = IO.Path.Combine(InstallDir, "Plugins", New Reflection.AssemblyName(e.Name).Name & ".dll")
+                Return If(IO.File.Exists(file), Reflection.Assembly.LoadFrom(file), Nothing)
+            End Function
+    End Sub
+
     ''' <summary>Runs Body on the one thread that owns every window of the test run, as the program's UI thread does.</summary>
     Public Sub OnUi(ByVal Body As Action)
         If UiControl Is Nothing Then
-            ' The tests name plug-in classes; they resolve to the copies the host loads from Plugins.
-            AddHandler AppDomain.CurrentDomain.AssemblyResolve,
-                Function(sender, e)
-                    Dim file As String = IO.Path.Combine(InstallDir, "Plugins", New Reflection.AssemblyName(e.Name).Name & ".dll")
-                    Return If(IO.File.Exists(file), Reflection.Assembly.LoadFrom(file), Nothing)
-                End Function
             Dim ready As New Threading.ManualResetEvent(False)
             Dim t As New Threading.Thread(
                 Sub()
@@ -103,6 +110,7 @@ Public Module TestHost
         Dim known As New List(Of Form)(Application.OpenForms.Cast(Of Form)())
         AddHandler timer.Tick,
             Sub()
+                known.RemoveAll(Function(k) Not k.Visible) ' a dialog shown again is answered again
                 For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
                     If f.Visible AndAlso f.Modal AndAlso Not known.Contains(f) AndAlso queue.Count > 0 Then
                         known.Add(f)
@@ -129,6 +137,10 @@ Public Module TestHost
     End Function
 
     ''' <summary>Clicks the dialog's button with that text.</summary>
+    Public Function Choosing(ByVal Result As DialogResult) As Action(Of Form)
+        Return Sub(f) f.DialogResult = Result
+    End Function
+
     Public Function Clicking(ByVal ButtonText As String) As Action(Of Form)
         Return Sub(f) ClickButton(f, ButtonText)
     End Function

@@ -56,12 +56,14 @@ Public Class frmDefListÖffnen
         Dim dir As New IO.DirectoryInfo(DefCtrl.GetSettingsFolder)
         If Not dir.Exists Then
             Info.Show(EnumInfowichtigkeit.Fehler, "Konnte vorhandene DefListen nicht einlesen")
+            clsGenericRemote.AutoRemoveAltController(Me, mMyRemote)
             Me.Close()
             Exit Sub
         End If
         Dateien = dir.GetFiles("*.x10Rec")
         If Dateien.Length = 0 Then
             Info.Show(EnumInfowichtigkeit.Fehler, "Konnte vorhandene DefListen nicht einlesen")
+            clsGenericRemote.AutoRemoveAltController(Me, mMyRemote)
             Me.Close()
             Exit Sub
         End If

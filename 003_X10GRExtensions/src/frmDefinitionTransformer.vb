@@ -57,7 +57,8 @@ Public Class frmDefinitionTransformer
         Dim mIndex As Integer
         Dim mDefinition As StrucDefinition
         Dim myButtonAndRemoteID As StrucKey
-        For Each mCheckedIndex In lstDefinitions.CheckedIndices
+        ' A copy of the checked indexes: the loop unchecks each entry it has moved.
+        For Each mCheckedIndex In lstDefinitions.CheckedIndices.Cast(Of Integer)().ToArray()
             ' This index stays valid only while the host's definition list keeps the order it had
             ' when the form loaded.
             mIndex = CType(lstDefinitions.Items(mCheckedIndex), DefInList).Index

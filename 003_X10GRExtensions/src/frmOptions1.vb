@@ -15,8 +15,9 @@ Public Class frmOptions1
 
     Private Sub frmOptions1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Setting the index raises SelectedIndexChanged, which writes the same value back.
-        cboNummernEingabe.SelectedIndex = Settings.Setting("GRNummernEingabe")
-        chkMsgBoxErsatz.Checked = (Settings.Setting("GRMsgBoxErsatz") = "1")
+        ' Read with the defaults that clsNumberMsgBoxReplacer applies at load.
+        cboNummernEingabe.SelectedIndex = Settings.GetSettingWithDefault("GRNummernEingabe", "2")
+        chkMsgBoxErsatz.Checked = (Settings.GetSettingWithDefault("GRMsgBoxErsatz", "1") = "1")
     End Sub
 
     Private Sub cmdSchließen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSchließen.Click

@@ -103,22 +103,33 @@ Public Module TestHost
         Return IO.File.ReadAllText(file)
     End Function
 
-    ''' <summary>Runs Command; the next windows that open (one per answer) are handed in turn to the answers.</summary>
+    ''' <summary>
+    ''' Runs Command; the next windows that open (one per answer) are handed in turn to the answers.
+    ''' A dialog still open 10 s after the answers ran out is cancelled, and the test fails.
+    ''' </summary>
     Public Sub Answering(ByVal Command As Action, ParamArray Answers() As Action(Of Form))
         Dim queue As New Queue(Of Action(Of Form))(Answers)
         Dim timer As New Timer With {.Interval = 100}
         Dim known As New List(Of Form)(Application.OpenForms.Cast(Of Form)())
+        Dim idle As Integer, stuck As String = Nothing
         AddHandler timer.Tick,
             Sub()
                 known.RemoveAll(Function(k) Not k.Visible) ' a dialog shown again is answered again
-                For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                    If f.Visible AndAlso f.Modal AndAlso Not known.Contains(f) AndAlso queue.Count > 0 Then
+                Dim modal As List(Of Form) = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f.Modal).ToList()
+                For Each f As Form In modal
+                    If Not known.Contains(f) AndAlso queue.Count > 0 Then
                         known.Add(f)
                         ' Posted, so that a dialog the answer opens is answered by the next tick.
                         Dim answer As Action(Of Form) = queue.Dequeue()
                         f.BeginInvoke(answer, f)
+                        idle = 0
                     End If
                 Next
+                idle = If(queue.Count = 0 AndAlso modal.Count > 0, idle + 1, 0)
+                If idle > 100 Then
+                    stuck = modal.Last().Text & ": " & If(modal.Last().GetType().Name = "MessageBoxForm", BoxText(modal.Last()), "")
+                    modal.Last().DialogResult = DialogResult.Cancel
+                End If
             End Sub
         timer.Start()
         Try
@@ -126,6 +137,7 @@ Public Module TestHost
         Finally
             timer.Stop()
         End Try
+        If stuck IsNot Nothing Then Throw New Exception("Unbeantworteter Dialog " & stuck)
     End Sub
 
     ''' <summary>Types Text into the dialog's text box and confirms it.</summary>

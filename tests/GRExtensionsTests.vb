@@ -5,6 +5,13 @@ Imports X10GRExtensions
 
 ''' <summary>The jobs of X10GRExtensions, through the host and simulated remote presses.</summary>
 Public Class GRExtensionsTests
+    <Runtime.InteropServices.DllImport("libx10winapi.so")>
+    Private Shared Function FindWindow(ByVal ClassName As String, ByVal Title As String) As Integer
+    End Function
+    <Runtime.InteropServices.DllImport("libx10winapi.so")>
+    Private Shared Function SetForegroundWindow(ByVal Window As IntPtr) As Integer
+    End Function
+
     Public Sub New()
         ResolvePluginsFromInstall()
     End Sub
@@ -160,6 +167,34 @@ Public Class GRExtensionsTests
                  Assert.Equal({"Aktion: SMSTastatur mit Autodeaktivieren", "SMSTastatur aktiviert", "abc ==> Abc", "A", "B", "d", "g", "h", "i", "4", "g", "g ==> G", " ",
                                "abc ==> Abc", "Abc ==> ABC", "J", " ", "SMSTastatur deaktiviert"}, lines)
                  Assert.False(clsGenericRemote.ButtonPressed(1, GRButtons.Number2, ButtonState.Pressed))
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SmsKeyboardKeysReachTheFocusedWindow()
+        OnUi(Sub()
+                 Host.Command("clear")
+                 Run("new 73 2", Clicking("No"))
+                 Dim f As New Form With {.Text = "SMS-Ziel"}
+                 Dim box As New TextBox With {.Multiline = True, .Dock = DockStyle.Fill, .Text = "xyz"}
+                 f.Controls.Add(box)
+                 f.Show()
+                 Pump(300)
+                 SetForegroundWindow(New IntPtr(FindWindow(Nothing, "SMS-Ziel")))
+                 box.Focus()
+                 box.SelectionStart = 3
+                 Run("run")
+                 Dim typed As New List(Of String)
+                 Capture(Sub()
+                             For Each b As GRButtons In {GRButtons.Ok, GRButtons.Zielfernbedienung2, GRButtons.DoubleSkipPlus, GRButtons.Number2}
+                                 Press(b)                                    ' Löschen, left, Enter (not the end here), "a"
+                                 Pump(1200)
+                                 typed.Add(box.Text.Replace(vbCr, ""))
+                             Next
+                             Press(GRButtons.Zielfernbedienung)
+                         End Sub)
+                 f.Close()
+                 Assert.Equal({"xy", "xy", "x" & vbLf & "y", "x" & vbLf & "ay"}, typed)
              End Sub)
     End Sub
 

@@ -15,8 +15,11 @@ Public Module TestHost
 
     Public Function Host() As clsHost
         If mHost Is Nothing Then
-            mHost = New clsHost(InstallDir)
-            mHost.LoadPlugins()
+            ' Made on the UI thread, which its Invoke runs on.
+            OnUi(Sub()
+                     mHost = New clsHost(InstallDir)
+                     mHost.LoadPlugins()
+                 End Sub)
         End If
         Return mHost
     End Function

@@ -16,6 +16,12 @@ Public Class DiversesTests
         Return path
     End Function
 
+    ''' <summary>What the script wrote, once the started process had time to run.</summary>
+    Private Shared Function ScriptOutput(ByVal Folder As String) As String
+        Pump(1000)
+        Return IO.File.ReadAllText(IO.Path.Combine(Folder, "out")).Trim()
+    End Function
+
     ''' <summary>Starts a process under a name of its own and returns it.</summary>
     Private Shared Function StartNamed(ByVal Name As String) As Process
         Dim exe As String = IO.Path.Combine(IO.Path.GetTempPath(), Name)
@@ -95,8 +101,7 @@ Public Class DiversesTests
                  Run("new 17 5", Picking(program))
                  Assert.Equal("Anwendung ausführen: x10_shell_command_test_script.sh", LastAction.Description)
                  Run("run")
-                 Pump(1000)
-                 Assert.Equal("ok", IO.File.ReadAllText(IO.Path.Combine(d, "out")).Trim())
+                 Assert.Equal("ok", ScriptOutput(d))
              End Sub)
     End Sub
 
@@ -109,8 +114,7 @@ Public Class DiversesTests
                  Run("new 17 6", Typing(command))
                  Assert.Equal("Shellbefehl: " & command.Substring(0, 40), LastAction.Description)
                  Run("run")
-                 Pump(1000)
-                 Assert.Equal("ok", IO.File.ReadAllText(IO.Path.Combine(d, "out")).Trim())
+                 Assert.Equal("ok", ScriptOutput(d))
              End Sub)
     End Sub
 
@@ -123,8 +127,7 @@ Public Class DiversesTests
                  Run("new 17 10", Typing(command), Typing("a&b"))
                  Assert.Equal(command & "&a&b", LastAction.AdditionalInformation)
                  Run("run")
-                 Pump(1000)
-                 Assert.Equal("a&b", IO.File.ReadAllText(IO.Path.Combine(d, "out")).Trim())
+                 Assert.Equal("a&b", ScriptOutput(d))
              End Sub)
     End Sub
 

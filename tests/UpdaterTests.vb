@@ -95,6 +95,16 @@ Public Class UpdaterTests
                                                        End Function)) & "</Files>"
     End Function
 
+    ''' <summary>Runs Body with Server answering.</summary>
+    Private Shared Sub Serving(ByVal Server As clsUpdateServer, ByVal Body As Action)
+        Server.Start()
+        Try
+            Body()
+        Finally
+            Server.Stop()
+        End Try
+    End Sub
+
     ''' <summary>Runs the Updater with Switch; True when it started the main program with StartSwitch, which is then ended.</summary>
     Private Shared Function StartsMainProgram(ByVal Switch As String, ByVal StartSwitch As String) As Boolean
         Dim line As String = "X10Receiver.NET gestartet " & StartSwitch
@@ -112,16 +122,13 @@ Public Class UpdaterTests
 
     <Fact>
     Public Sub UpdateCheckEndsAtTheLicenceGate()
-        Dim server As New clsUpdateServer(Port, InstallDir)
-        server.Start()
         Dim seen As New List(Of String)
-        Try
-            OnUi(Sub() Answering(Sub() modUpdater.Main({}), Noting(seen, "OK"), Sub(f) f.DialogResult = DialogResult.Cancel, Noting(seen, "No")))
-            RegisterPlaceholderSerial()
-            OnUi(Sub() Answering(Sub() modUpdater.Main({}), Noting(seen, "OK"), Sub(f) f.DialogResult = DialogResult.Cancel, Noting(seen, "No")))
-        Finally
-            server.Stop()
-        End Try
+        Serving(New clsUpdateServer(Port, InstallDir),
+                Sub()
+                    OnUi(Sub() Answering(Sub() modUpdater.Main({}), Noting(seen, "OK"), Sub(f) f.DialogResult = DialogResult.Cancel, Noting(seen, "No")))
+                    RegisterPlaceholderSerial()
+                    OnUi(Sub() Answering(Sub() modUpdater.Main({}), Noting(seen, "OK"), Sub(f) f.DialogResult = DialogResult.Cancel, Noting(seen, "No")))
+                End Sub)
         Assert.Equal({"Downloadfehler beim Update", "Soll der X10Receiver jetzt gestartet werden",
                       "Fehler beim Update: ungültiger Serial", "Soll der X10Receiver jetzt gestartet werden"}, seen)
     End Sub
@@ -131,19 +138,16 @@ Public Class UpdaterTests
         Dim served As String = NewDir()
         Write(IO.Path.Combine(served, "X10Diverses.dll"), "neu")
         RegisterPlaceholderSerial()
-        Dim server As New ListServer(served, FileList("X10Diverses.dll 2.0.0.0", "X10GRExtensions.dll 1.0.0.0"))
-        server.Start()
         Dim steps As New List(Of Boolean)
-        Try
-            OnUi(Sub() Answering(Sub() modUpdater.Main({}),
-                                 Sub(f)
-                                     Dim u As frmUpdate = CType(f, frmUpdate)
-                                     steps.AddRange({u.chkConn.Checked, u.chkDownInfo.Checked, u.chkNoUpAviable.Checked, u.chkDownloading.Checked, u.chkFullyDownloaded.Checked, u.chkFinish.Checked})
-                                     u.DialogResult = DialogResult.Cancel
-                                 End Sub, Clicking("No")))
-        Finally
-            server.Stop()
-        End Try
+        Serving(New ListServer(served, FileList("X10Diverses.dll 2.0.0.0", "X10GRExtensions.dll 1.0.0.0")),
+                Sub()
+                    OnUi(Sub() Answering(Sub() modUpdater.Main({}),
+                                         Sub(f)
+                                             Dim u As frmUpdate = CType(f, frmUpdate)
+                                             steps.AddRange({u.chkConn.Checked, u.chkDownInfo.Checked, u.chkNoUpAviable.Checked, u.chkDownloading.Checked, u.chkFullyDownloaded.Checked, u.chkFinish.Checked})
+                                             u.DialogResult = DialogResult.Cancel
+                                         End Sub, Clicking("No")))
+                End Sub)
         Assert.Equal({True, True, False, True, True, True}, steps)
         Assert.Equal("neu", IO.File.ReadAllText(IO.Path.Combine(StartupPath, "Plugins", "X10Diverses.dll")))
         Assert.False(IO.File.Exists(IO.Path.Combine(StartupPath, "Plugins", "X10GRExtensions.dll")))
@@ -158,13 +162,10 @@ Public Class UpdaterTests
         Dim found As List(Of String) = Nothing
         RegisterPlaceholderSerial()
         For Each answer As String In {list, "error", "<Files><File"}
-            Dim server As New ListServer(InstallDir, answer)
-            server.Start()
-            Try
-                OnUi(Sub() found = New frmUpdate().UpdatesAvailable())
-            Finally
-                server.Stop()
-            End Try
+            Serving(New ListServer(InstallDir, answer),
+                    Sub()
+                        OnUi(Sub() found = New frmUpdate().UpdatesAvailable())
+                    End Sub)
             If answer = list Then Assert.Equal({"ok", "X10Receiver.NET.exe", "X10Interfaces.dll", "Build.dll", "X10Diverses.dll"}, found)
         Next
         Assert.Equal("parsingerror", found.Single())
@@ -213,15 +214,12 @@ Public Class UpdaterTests
 
     <Fact>
     Public Sub PluginManagerEndsAtTheLicenceGate()
-        Dim server As New clsUpdateServer(Port, InstallDir)
-        server.Start()
         Dim seen As New List(Of String)
-        Try
-            OnUi(Sub() Answering(Sub() modUpdater.Main({"-doplugindownload"}), Sub(f)
-                                                                                     End Sub, Noting(seen, "OK"), Noting(seen, "No")))
-        Finally
-            server.Stop()
-        End Try
+        Serving(New clsUpdateServer(Port, InstallDir),
+                Sub()
+                    OnUi(Sub() Answering(Sub() modUpdater.Main({"-doplugindownload"}), Sub(f)
+                                                                                             End Sub, Noting(seen, "OK"), Noting(seen, "No")))
+                End Sub)
         Assert.Equal({"Es sind keine neuen Plugins zum Download vorhanden", "Soll der X10Receiver wieder gestartet werden?"}, seen)
     End Sub
 
@@ -232,27 +230,24 @@ Public Class UpdaterTests
         Dim served As String = NewDir()
         IO.File.Copy(IO.Path.Combine(InstallDir, "Plugins", "X10GRExtensions.dll"), IO.Path.Combine(served, "X10GRExtensions.dll"))
         IO.File.Copy(IO.Path.Combine(InstallDir, "X10GenericRemote.dll"), IO.Path.Combine(served, "X10GenericRemote.dll"))
-        Dim server As New ListServer(served, FileList("X10GRExtensions.dll 1.0.0.0", "..\evil.dll 1.0.0.0"))
-        server.Start()
         Dim seen As New List(Of String)
         Dim shown As New List(Of String)
-        Try
-            OnUi(Sub() Answering(Sub() modUpdater.Main({"-doplugindownload"}),
-                                 Sub(d)
-                                     Dim f As frmPluginDownloader = CType(d, frmPluginDownloader)
-                                     shown.AddRange(f.lstLocalPlugins.Items.Cast(Of String)())
-                                     f.lstLocalPlugins.SelectedItem = "Local.dll"
-                                     shown.Add(f.lblLocVersion.Text)
-                                     ClickOn(f.cmdLöschen)
-                                     f.lstRemotePlugins.SelectedItem = "X10GRExtensions.dll"
-                                     ClickOn(f.cmdDownload)
-                                     f.lstRemotePlugins.SelectedItem = "..\evil.dll"
-                                     ClickOn(f.cmdDownload)
-                                     ClickOn(f.cmdSchließen)
-                                 End Sub, Clicking("Yes"), Noting(seen, "Yes"), Noting(seen, "OK"), Noting(seen, "OK"), Noting(seen, "No")))
-        Finally
-            server.Stop()
-        End Try
+        Serving(New ListServer(served, FileList("X10GRExtensions.dll 1.0.0.0", "..\evil.dll 1.0.0.0")),
+                Sub()
+                    OnUi(Sub() Answering(Sub() modUpdater.Main({"-doplugindownload"}),
+                                         Sub(d)
+                                             Dim f As frmPluginDownloader = CType(d, frmPluginDownloader)
+                                             shown.AddRange(f.lstLocalPlugins.Items.Cast(Of String)())
+                                             f.lstLocalPlugins.SelectedItem = "Local.dll"
+                                             shown.Add(f.lblLocVersion.Text)
+                                             ClickOn(f.cmdLöschen)
+                                             f.lstRemotePlugins.SelectedItem = "X10GRExtensions.dll"
+                                             ClickOn(f.cmdDownload)
+                                             f.lstRemotePlugins.SelectedItem = "..\evil.dll"
+                                             ClickOn(f.cmdDownload)
+                                             ClickOn(f.cmdSchließen)
+                                         End Sub, Clicking("Yes"), Noting(seen, "Yes"), Noting(seen, "OK"), Noting(seen, "OK"), Noting(seen, "No")))
+                End Sub)
         Assert.Equal({"Local.dll", "Version: 1.0.0.0"}, shown)
         Assert.False(IO.File.Exists(IO.Path.Combine(StartupPath, "Plugins", "Local.dll")))
         Assert.Equal("Die folgenden Dateien werden von X10GRExtensions.dll benötigt: X10GenericRemote.dll. Wollen Sie sie ebenfalls herunterladen?", seen(0))

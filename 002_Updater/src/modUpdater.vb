@@ -116,7 +116,7 @@ Module modUpdater
                 End If
                 IO.File.Move(f, fx)
             Next
-            IO.Directory.Delete(IO.Path.GetDirectoryName(IO.Path.GetDirectoryName(sSource.TrimEnd("\"c))), True)
+            IO.Directory.Delete(IO.Path.GetDirectoryName(sSource.TrimEnd("\"c)), True)
         Catch ex As Exception
             MessageBox.Show(ex.Message & ControlChars.NewLine & ex.StackTrace)
         End Try

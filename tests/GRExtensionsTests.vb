@@ -226,25 +226,28 @@ Public Class GRExtensionsTests
              End Sub)
     End Sub
 
+    ''' <summary>The numbers the host's number command printed.</summary>
+    Private Shared Function Numbers(ByVal Shown As String) As IEnumerable(Of String)
+        Return Shown.Split(ChrW(10)).Where(Function(l) l.StartsWith("Nummer: "))
+    End Function
+
     <Fact>
     Public Sub NumberEntryOnTheInfoDisplay()
         OnUi(Sub()
-                 Host()
-                 Dim numbers As New List(Of Integer)
                  Dim shown As String = Capture(Sub()
-                                                   clsGetNumber.GetNumber("Kanal", "", Sub(n) numbers.Add(n))
+                                                   Host.Command("number Kanal")
                                                    For Each b As GRButtons In {GRButtons.Number1, GRButtons.Number2, GRButtons.Up, GRButtons.Up, GRButtons.Down, GRButtons.Info, GRButtons.OK}
                                                        Press(b)
                                                    Next
-                                                   clsGetNumber.GetNumber("Kanal", "", Sub(n) numbers.Add(n))
+                                                   Host.Command("number Kanal")
                                                    For i As Integer = 1 To 11
                                                        Press(GRButtons.Number9)
                                                    Next
                                                    Press(GRButtons.OK)
-                                                   clsGetNumber.GetNumber("Kanal", "", Sub(n) numbers.Add(n))
+                                                   Host.Command("number Kanal")
                                                    Press(GRButtons.RewindStill)
                                                End Sub)
-                 Assert.Equal({1}, numbers)
+                 Assert.Equal({"Nummer: 1"}, Numbers(shown))
                  Assert.Contains("Kanal: 12_", shown)
                  Assert.Contains("Kanal: 14_", shown)
                  Assert.Contains("Zu lange Zahl!", shown)
@@ -255,20 +258,31 @@ Public Class GRExtensionsTests
     <Fact>
     Public Sub NumberEntryInTheWindow()
         OnUi(Sub()
-                 Host()
-                 Dim numbers As New List(Of Integer)
-                 frmGetNumber.GetNumber("Kanal", "7", Sub(n) numbers.Add(n))
-                 Dim f As frmGetNumber = Open(Of frmGetNumber)()
-                 Assert.Equal("Kanal", f.Text)
-                 For Each b As GRButtons In {GRButtons.Number2, GRButtons.Links, GRButtons.Rechts, GRButtons.Rechts, GRButtons.Ced, GRButtons.Number5}
-                     Press(b)
-                 Next
-                 Assert.Equal("75", f.txtNumber.Text)
-                 Press(GRButtons.Play)
-                 Assert.Equal({75}, numbers)
-                 frmGetNumber.GetNumber("Kanal", "", Sub(n) numbers.Add(n))
-                 Press(GRButtons.Rewind)
-                 Assert.Equal({75}, numbers)
+                 Dim old As String = Settings.Setting("GRNummernEingabe")
+                 Settings.Setting("GRNummernEingabe") = "1"
+                 Host.FindPlugin(401).LoadPlugin(Host)
+                 Try
+                     Dim shown As String = Capture(Sub()
+                                                       Host.Command("number Kanal")
+                                                       Dim f As frmGetNumber = Open(Of frmGetNumber)()
+                                                       Assert.Equal("Kanal", f.Text)
+                                                       f.txtNumber.Text = "abc"
+                                                       Press(GRButtons.Play)
+                                                       Assert.Equal("", f.txtNumber.Text)
+                                                       For Each b As GRButtons In {GRButtons.Number7, GRButtons.Number2, GRButtons.Links, GRButtons.Rechts, GRButtons.Rechts, GRButtons.Ced, GRButtons.Number5}
+                                                           Press(b)
+                                                       Next
+                                                       Assert.Equal("75", f.txtNumber.Text)
+                                                       Press(GRButtons.Play)
+                                                       Host.Command("number Kanal")
+                                                       Press(GRButtons.Rewind)
+                                                   End Sub)
+                     Assert.Contains("Bitte eine Zahl eingeben oder Delete drücken", shown)
+                     Assert.Equal({"Nummer: 75"}, Numbers(shown))
+                 Finally
+                     Settings.Setting("GRNummernEingabe") = If(old, "2")
+                     Host.FindPlugin(401).LoadPlugin(Host)
+                 End Try
                  Assert.False(clsGenericRemote.ButtonPressed(1, GRButtons.Play, ButtonState.Pressed))
              End Sub)
     End Sub

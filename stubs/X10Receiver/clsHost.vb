@@ -95,6 +95,8 @@ Public Class clsHost
                     Dim button As GRButtons = CType([Enum].Parse(GetType(GRButtons), w(2), True), GRButtons)
                     Dim state As ButtonState = If(w.Length > 3, CType([Enum].Parse(GetType(ButtonState), w(3), True), ButtonState), ButtonState.Pressed)
                     Console.WriteLine("Antwort: " & clsGenericRemote.ButtonPressed(CInt(w(1)), button, state))
+                Case "number"
+                    modExchange.GetNumber(w(1), "", Sub(n) Console.WriteLine("Nummer: " & n))
                 Case "defs"
                     PrintDefinitions()
                 Case "quit"

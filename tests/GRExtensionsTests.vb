@@ -98,6 +98,9 @@ Public Class GRExtensionsTests
                  Run("run")
                  Capture(Sub() Press(GRButtons.PWR))
                  Assert.Empty(Application.OpenForms.OfType(Of frmDefListÖffnen)().Where(Function(f) f.Visible))
+                 Run("run")
+                 Open(Of frmDefListÖffnen)().Close()                   ' the window's close box
+                 Assert.False(clsGenericRemote.ButtonPressed(1, GRButtons.ChDwn, ButtonState.Pressed))
                  For Each f As String In IO.Directory.GetFiles(SettingsDir, "*.x10Rec")
                      IO.File.Delete(f)
                  Next
@@ -147,6 +150,7 @@ Public Class GRExtensionsTests
                  Run("new 73 2", Clicking("Yes"))
                  Assert.Equal("1", Host.Actions(0).AdditionalInformation)
                  Dim shown As String = Run("run") & Capture(Sub()
+                                                                Answering(Sub() Press(GRButtons.Play)) ' no digit: passed on, no message box
                                                                 Press(GRButtons.Pvr)          ' Abc: the next letter only is upper case
                                                                 Press(GRButtons.Number2)
                                                                 Press(GRButtons.Number2)
@@ -191,10 +195,14 @@ Public Class GRExtensionsTests
                                  Pump(1200)
                                  typed.Add(box.Text.Replace(vbCr, ""))
                              Next
+                             Press(GRButtons.Number3)
+                             Press(GRButtons.DoubleSkipPlus)                 ' "d" is still pending: typed before Enter
+                             Pump(1200)
+                             typed.Add(box.Text.Replace(vbCr, ""))
                              Press(GRButtons.Zielfernbedienung)
                          End Sub)
                  f.Close()
-                 Assert.Equal({"xy", "xy", "x" & vbLf & "y", "x" & vbLf & "ay"}, typed)
+                 Assert.Equal({"xy", "xy", "x" & vbLf & "y", "x" & vbLf & "ay", "x" & vbLf & "ad" & vbLf & "y"}, typed)
              End Sub)
     End Sub
 
@@ -246,7 +254,11 @@ Public Class GRExtensionsTests
                                                    Press(GRButtons.OK)
                                                    Host.Command("number Kanal")
                                                    Press(GRButtons.RewindStill)
+                                                   Host.Command("number Kanal")
+                                                   Press(GRButtons.OK)                 ' nothing typed: the prompt is hidden
+                                                   Pump(700)
                                                End Sub)
+                 Assert.Null(Info.Current)
                  Assert.Equal({"Nummer: 1"}, Numbers(shown))
                  Assert.Contains("Kanal: 12_", shown)
                  Assert.Contains("Kanal: 14_", shown)
@@ -276,6 +288,8 @@ Public Class GRExtensionsTests
                                                        Press(GRButtons.Play)
                                                        Host.Command("number Kanal")
                                                        Press(GRButtons.Rewind)
+                                                       Host.Command("number Kanal")
+                                                       Open(Of frmGetNumber)().Close()  ' the window's close box frees the remote too
                                                    End Sub)
                      Assert.Contains("Bitte eine Zahl eingeben oder Delete drücken", shown)
                      Assert.Equal({"Nummer: 75"}, Numbers(shown))
@@ -302,6 +316,8 @@ Public Class GRExtensionsTests
                  Dim output As String = Capture(Sub() Press(GRButtons.Number2))
                  Assert.Contains("Aktion: Prozess 50 ms anhalten (Kurz warten)", output)
                  Assert.DoesNotContain("Aktion: Nichts", output)
+                 ' Enter while the menu fades out chooses nothing more.
+                 Assert.Empty(Capture(Sub() GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(menu, {New KeyEventArgs(Keys.Enter)})))
                  Pump(600)
              End Sub)
     End Sub
@@ -367,6 +383,24 @@ Public Class GRExtensionsTests
                  Assert.Equal("Diverses/Sound abspielen", fast.lblAct.Text)
                  ClickOn(fast.OK_Button)
                  Assert.False(clsGenericRemote.ButtonPressed(1, GRButtons.Number5, ButtonState.Pressed))
+                 ' With no output plug-in the dialog closes at once and frees the remote.
+                 Dim outputs As List(Of IPlugin) = Host.Plugins.Where(Function(p) TypeOf p Is IOutput).ToList()
+                 Host.Plugins.RemoveAll(Function(p) TypeOf p Is IOutput)
+                 Dim empty As New frmFastConfig
+                 Dim thrown As New List(Of Exception)
+                 Dim noting As New Threading.ThreadExceptionEventHandler(Sub(sender, e) thrown.Add(e.Exception))
+                 AddHandler Application.ThreadException, noting        ' as the program's own handler would
+                 Try
+                     empty.Show()
+                     Assert.Empty(thrown)
+                     Assert.False(empty.Visible)
+                 Finally
+                     RemoveHandler Application.ThreadException, noting
+                     Host.Plugins.AddRange(outputs)
+                     empty.Dispose()                                    ' Mono keeps a form closed in its Load
+                 End Try
+                 Assert.Contains("Kanal:", Capture(Sub() Host.Command("number Kanal")))
+                 Press(GRButtons.Info)
              End Sub)
     End Sub
 

@@ -157,24 +157,25 @@ Public Class clsX10DiversesOut
                 Return True
             Case 1, 2
                 'Soundfile
-                Dim dialog As New OpenFileDialog
-                With dialog
-                    .CheckFileExists = True
-                    .CheckPathExists = True
-                    .Filter = "Alle Audiodateien|*.wav;*.mid;*.midi;*.mp3;*.mp4;*.wave|Alle Dateien|*.*"
-                    .Multiselect = False
-                    .Title = "Bitte wählen Sie eine Audiodatei"
+                Using dialog As New OpenFileDialog
+                    With dialog
+                        .CheckFileExists = True
+                        .CheckPathExists = True
+                        .Filter = "Alle Audiodateien|*.wav;*.mid;*.midi;*.mp3;*.mp4;*.wave|Alle Dateien|*.*"
+                        .Multiselect = False
+                        .Title = "Bitte wählen Sie eine Audiodatei"
 
-                    If .ShowDialog <> DialogResult.OK Then
-                        Return False
-                    End If
-                    TheAction.AdditionalInformation = .FileName
-                    If TheAction.ActionID = 1 Then
-                        TheAction.Description = "Sound Abspielen: " & System.IO.Path.GetFileName(.FileName)
-                    Else
-                        TheAction.Description = "Abspielen (Loop): " & System.IO.Path.GetFileName(.FileName)
-                    End If
-                End With
+                        If .ShowDialog <> DialogResult.OK Then
+                            Return False
+                        End If
+                        TheAction.AdditionalInformation = .FileName
+                        If TheAction.ActionID = 1 Then
+                            TheAction.Description = "Sound Abspielen: " & System.IO.Path.GetFileName(.FileName)
+                        Else
+                            TheAction.Description = "Abspielen (Loop): " & System.IO.Path.GetFileName(.FileName)
+                        End If
+                    End With
+                End Using
                 Return True
             Case 4
                 ' An empty AdditionalInformation means a new action, so the box is pre-filled with
@@ -259,6 +260,7 @@ Public Class clsX10DiversesOut
                     .Filter = "Anwendungen|*.exe; *.bat|Alle Dateien|*.*"
                     .Title = "Bitte wählen Sie eine Anwendung"
                     If .ShowDialog = DialogResult.Cancel Then
+                        dialog.Dispose()
                         Return False
                     End If
                     TheAction.AdditionalInformation = .FileName

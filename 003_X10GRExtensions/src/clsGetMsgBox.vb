@@ -108,8 +108,9 @@ Public Class clsGetMsgBox
             End Select
             Return Not X10GenericRemote.clsGenericRemote.DefinitionsAreAlwaysActive
         End If
-        ' The box is found by its window title alone.
-        Dim winX As IntPtr = CType(FindWindow(Nothing, xTitle), IntPtr)
+        ' The box is found by its title and by "#32770", the window class of dialog boxes, so that
+        ' another window with the same title is not taken for it.
+        Dim winX As IntPtr = CType(FindWindow("#32770", xTitle), IntPtr)
         If winX = IntPtr.Zero Then
             Info.Show(EnumInfowichtigkeit.Fehlermeldung, "Fehler beim Schließen der Messagebox per Fernbedienung!")
             ' If it is not found, no result is delivered and the handler stays registered.

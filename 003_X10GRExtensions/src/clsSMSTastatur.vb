@@ -61,8 +61,9 @@ Public Class clsSMSTastatur
 
             '' Enter ausführen...
             Case GRButtons.DoubleSkipPlus, GRButtons.Zielfernbedienung9
-                ' Enter is sent before the keyboard is removed, so it reaches the focused window
-                ' either way.
+                ' A pending letter is typed first, so that Enter ends the whole text. Enter is sent
+                ' before the keyboard is removed, so it reaches the focused window either way.
+                If AktTaste <> -1 Then tmrTimeOut.Stop() : AktKeysSenden()
                 keybd_event(Windows.Forms.Keys.Enter, 0, 0, 0) : keybd_event(Windows.Forms.Keys.Enter, 0, KEYEVENTF_KEYUP, 0)
                 If CloseAtEnter Then
                     Info.Show(EnumInfowichtigkeit.Hinweis_nicht_ablesbar, "SMSTastatur deaktiviert", False, True)
@@ -123,10 +124,9 @@ Public Class clsSMSTastatur
 
             Case Else
                 Dim tmp As Integer = GetNumberFromButton(xButton)
-                ' Buttons with no digit are not typed. The return value then follows
-                ' DefinitionsAreAlwaysActive instead of being True.
+                ' Buttons with no digit are not typed but passed on silently. The return value then
+                ' follows DefinitionsAreAlwaysActive instead of being True.
                 If tmp = -1 Then
-                    MsgBox(xButton.ToString())
                     Return Not clsGenericRemote.DefinitionsAreAlwaysActive
                 End If
                 If AktTaste = -1 Then

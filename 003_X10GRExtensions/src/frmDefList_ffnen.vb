@@ -21,6 +21,11 @@ Public Class frmDefListÖffnen
         Close()
     End Sub
 
+    Private Sub frmDefListÖffnen_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        ' Also when the window's close box closes it.
+        clsGenericRemote.AutoRemoveAltController(Me, mMyRemote)
+    End Sub
+
     Public Function ButtonEvent(ByVal xRemoteID As Integer, ByVal xButton As X10GenericRemote.GRButtons, ByVal xButtonState As X10GenericRemote.ButtonState) As Boolean Implements X10GenericRemote.IAlternativeRemoteHandler.ButtonEvent
         ' Only Pressed acts. Other states and unlisted buttons return the negation of
         ' DefinitionsAreAlwaysActive; handled buttons always return True.

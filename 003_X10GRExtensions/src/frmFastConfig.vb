@@ -97,7 +97,11 @@ Public Class frmFastConfig
     ''' <remarks>Sets up plugin and actionlists</remarks>
     Private Sub GoToFirst()
         ActPluginIndex = 0
-        ' Needs at least one output plugin, or indexing slot 0 throws.
+        ' With no output plugin there is nothing to define, and the dialog closes at once.
+        If PluginIDs.Length = 0 Then
+            UnloadMe()
+            Exit Sub
+        End If
         ActPluginID = PluginIDs(0)
         ActPluginName = OutputPlugins.Item(ActPluginID).PluginName
         ActActions = OutputPlugins.Item(ActPluginID).GetActionList()
@@ -224,6 +228,7 @@ Public Class frmFastConfig
         tmpDefinition.Output.Add(tmpAction)
         CType(clsGRExtensions.Host.GetAdvancedController, IDefinitionControlling).AddDefinition(tmpDefinition, True)
         SkipToNextAktion()
+        Return True
     End Function
 
     ''' <summary>

@@ -30,16 +30,16 @@ Public Class frmGetNumber
             Info.Show(EnumInfowichtigkeit.Wichtig, "Bitte eine Zahl eingeben oder Delete drücken")
             txtNumber.Text = ""
         Else
-            clsGenericRemote.AutoRemoveAltController(Me, mMyRemote)
             Dim RGetNumber As Integer
             ' CInt throws above Integer range; for example "3000000000" exceeds 2147483647, so a
-            ' message is shown and the delegate is not called.
+            ' message is shown, the delegate is not called and the remote stays with the dialog.
             Try
                 RGetNumber = CInt(txtNumber.Text)
             Catch
                 MessageBox.Show("Zu lange Zahl!")
                 Exit Sub
             End Try
+            clsGenericRemote.AutoRemoveAltController(Me, mMyRemote)
             ' The caller gets the value before the form closes.
             delResult(RGetNumber)
             DialogResult = Windows.Forms.DialogResult.OK
@@ -52,6 +52,11 @@ Public Class frmGetNumber
         clsGenericRemote.AutoRemoveAltController(Me, mMyRemote)
         DialogResult = Windows.Forms.DialogResult.Cancel
         Me.Close()
+    End Sub
+
+    Private Sub frmGetNumber_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        ' However the dialog closes, the remote is freed.
+        clsGenericRemote.AutoRemoveAltController(Me, mMyRemote)
     End Sub
 
     Public Function ButtonEvent(ByVal xRemoteID As Integer, ByVal xButton As X10GenericRemote.GRButtons, ByVal xButtonState As X10GenericRemote.ButtonState) As Boolean Implements IAlternativeRemoteHandler.ButtonEvent

@@ -47,6 +47,8 @@ Public Class frmOSMenu
     End Sub
 
     Public Sub FadeOut()
+        ' The menu has ended: a key pressed while it fades out chooses nothing more.
+        RemoveHandler Me.KeyDown, AddressOf frmOSMenu_KeyDown
         tmr.Interval = 20
         FadeModeIn = False
         tmr.Enabled = True
@@ -208,9 +210,6 @@ Public Class frmOSMenu
             Case GRButtons.Enter, GRButtons.DISHSlash_Maximize_Ein_Aus ' Auswählen
                 CloseMe(SelInd)
             Case GRButtons.Clear, GRButtons.Exit_Con, GRButtons.Red_Minimize_Über
-                If Not delCancel Is Nothing Then
-                    delCancel.Invoke()
-                End If
                 CancelMe()
             Case GRButtons.VolUp, GRButtons.Up
                 SelNext()

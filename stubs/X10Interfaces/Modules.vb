@@ -22,11 +22,16 @@ Public Delegate Sub delGetMsgBox(ByVal Message As String, ByVal Title As String,
 Public Module modInfo
     ''' <summary>The info display: each shown text is one line on standard output.</summary>
     Public Class Info
+        ''' <summary>The text the display shows now; Nothing once it is hidden.</summary>
+        Public Shared Current As String
+
         Public Shared Sub Show(ByVal Wichtigkeit As EnumInfowichtigkeit, ByVal Text As String, Optional ByVal Flag1 As Boolean = False, Optional ByVal Flag2 As Boolean = False)
+            Current = Text
             Console.WriteLine(Text)
         End Sub
 
         Public Shared Sub InfoAusblenden()
+            Current = Nothing
         End Sub
     End Class
 End Module

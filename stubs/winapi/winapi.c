@@ -55,8 +55,26 @@ static int title_equals(Display *d, Window w, const char *title)
     return equal;
 }
 
-/* The shown top-level X11 window whose title equals the given title, else 0. Mono keeps the X
- * window of a closed form unmapped for a while; that one is not a match. */
+/* Windows gives dialog boxes, a message box among them, the window class "#32770". X11 has no
+ * such class: here a dialog box is a modal window. */
+static int is_dialog(Display *d, Window w)
+{
+    int dialog = 0, format;
+    Atom type, modal = XInternAtom(d, "_NET_WM_STATE_MODAL", False);
+    unsigned long count, rest, i;
+    unsigned char *data = NULL;
+    if (XGetWindowProperty(d, w, XInternAtom(d, "_NET_WM_STATE", False), 0, 64, False, XA_ATOM,
+                           &type, &format, &count, &rest, &data) == Success && data) {
+        for (i = 0; i < count; i++)
+            dialog |= ((Atom *)data)[i] == modal;
+        XFree(data);
+    }
+    return dialog;
+}
+
+/* The shown top-level X11 window whose title equals the given title, else 0; with the class
+ * "#32770" only a dialog box (other class names are not checked). Mono keeps the X window of a
+ * closed form unmapped for a while; that one is not a match. */
 int FindWindow(const char *class_name, const char *title)
 {
     Display *d = get_display();
@@ -68,7 +86,8 @@ int FindWindow(const char *class_name, const char *title)
         for (i = 0; i < count && !found; i++) {
             XWindowAttributes attributes;
             if (XGetWindowAttributes(d, children[i], &attributes) && attributes.map_state == IsViewable
-                && title_equals(d, children[i], title))
+                && title_equals(d, children[i], title)
+                && (!class_name || strcmp(class_name, "#32770") != 0 || is_dialog(d, children[i])))
                 found = children[i];
         }
         if (children)

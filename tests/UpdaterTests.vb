@@ -17,11 +17,13 @@ Public Class UpdaterTests
     Private Class ListServer
         Inherits clsUpdateServer
         Private ReadOnly List As String
+        Public ReadOnly Asked As New List(Of String)
         Public Sub New(ByVal ServedFolder As String, ByVal UpdateList As String)
             MyBase.New(Port, ServedFolder)
             List = UpdateList
         End Sub
         Protected Overrides Function Answer(ByVal Url As Uri) As Byte()
+            Asked.Add(Url.GetLeftPart(UriPartial.Path))
             If Url.AbsolutePath.EndsWith("/update.php") Then Return Text.Encoding.UTF8.GetBytes(List)
             Return MyBase.Answer(Url)
         End Function
@@ -95,12 +97,14 @@ Public Class UpdaterTests
                                                        End Function)) & "</Files>"
     End Function
 
-    ''' <summary>Runs Body with Server answering.</summary>
+    ''' <summary>Runs Body with Server answering; its certificate is trusted meanwhile, as a user trusts it.</summary>
     Private Shared Sub Serving(ByVal Server As clsUpdateServer, ByVal Body As Action)
         Server.Start()
+        Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) certificate.GetCertHashString() = Server.Certificate.GetCertHashString()
         Try
             Body()
         Finally
+            Net.ServicePointManager.ServerCertificateValidationCallback = Nothing
             Server.Stop()
         End Try
     End Sub
@@ -139,7 +143,8 @@ Public Class UpdaterTests
         Write(IO.Path.Combine(served, "X10Diverses.dll"), "neu")
         RegisterPlaceholderSerial()
         Dim steps As New List(Of Boolean)
-        Serving(New ListServer(served, FileList("X10Diverses.dll 2.0.0.0", "X10GRExtensions.dll 1.0.0.0")),
+        Dim server As New ListServer(served, FileList("X10Diverses.dll 2.0.0.0", "X10GRExtensions.dll 1.0.0.0"))
+        Serving(server,
                 Sub()
                     OnUi(Sub() Answering(Sub() modUpdater.Main({}),
                                          Sub(f)
@@ -151,6 +156,7 @@ Public Class UpdaterTests
         Assert.Equal({True, True, False, True, True, True}, steps)
         Assert.Equal("neu", IO.File.ReadAllText(IO.Path.Combine(StartupPath, "Plugins", "X10Diverses.dll")))
         Assert.False(IO.File.Exists(IO.Path.Combine(StartupPath, "Plugins", "X10GRExtensions.dll")))
+        Assert.Equal({"http://v1.updateserver.example/plugins/update.php", "https://v1.updateserver.example/plugins/X10Diverses.dll"}, server.Asked)
     End Sub
 
     <Fact>
@@ -234,7 +240,8 @@ Public Class UpdaterTests
         IO.File.Copy(IO.Path.Combine(InstallDir, "X10GenericRemote.dll"), IO.Path.Combine(served, "X10GenericRemote.dll"))
         Dim seen As New List(Of String)
         Dim shown As New List(Of String)
-        Serving(New ListServer(served, FileList("X10GRExtensions.dll 1.0.0.0", "..\evil.dll 1.0.0.0")),
+        Dim server As New ListServer(served, FileList("X10GRExtensions.dll 1.0.0.0", "..\evil.dll 1.0.0.0"))
+        Serving(server,
                 Sub()
                     OnUi(Sub() Answering(Sub() modUpdater.Main({"-doplugindownload"}),
                                          Sub(d)
@@ -257,6 +264,9 @@ Public Class UpdaterTests
         Assert.True(IO.File.Exists(IO.Path.Combine(StartupPath, "Plugins", "X10GRExtensions.dll")))
         Assert.True(IO.File.Exists(IO.Path.Combine(StartupPath, "Plugins", "X10GenericRemote.dll")))
         Assert.False(IO.File.Exists(IO.Path.Combine(StartupPath, "evil.dll")))
+        Assert.Equal({"http://v1.pluginserver.example/plugins/update.php", "https://v1.pluginserver.example/plugins/requireddlls.calculate.php",
+                      "https://v1.pluginserver.example/plugins/X10GenericRemote.dll", "https://v1.pluginserver.example/plugins/X10GRExtensions.dll",
+                      "https://v1.pluginserver.example/plugins/requireddlls.calculate.php"}, server.Asked)
     End Sub
 
     <Fact>

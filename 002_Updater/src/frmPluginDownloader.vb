@@ -51,13 +51,16 @@ Public Class frmPluginDownloader
 
         If LocalFiles.Count = 0 Then
             cmdLöschen.Enabled = False
+        Else
+            cmdLöschen.Enabled = True
         End If
 
     End Sub
 
     Private Function LoadInfos() As Boolean
+        Dim XmlReader As XmlTextReader = Nothing
         Try
-            Dim XmlReader As New XmlTextReader(TempFile)
+            XmlReader = New XmlTextReader(TempFile)
             With XmlReader
                 While .Read
                     Select Case .NodeType
@@ -99,6 +102,7 @@ Public Class frmPluginDownloader
                 Return True
             End If
         Catch ex As System.Exception
+            If XmlReader IsNot Nothing Then XmlReader.Close()
             Return False
         End Try
     End Function
@@ -178,7 +182,7 @@ Public Class frmPluginDownloader
             If My.Computer.FileSystem.FileExists(LocalFilePath) Then
                 My.Computer.FileSystem.DeleteFile(LocalFilePath)
             End If
-            Downloader.DownloadFile("http://v1.pluginserver.example/plugins/" & RemoteFileName, LocalFilePath)
+            Downloader.DownloadFile("https://v1.pluginserver.example/plugins/" & RemoteFileName, LocalFilePath)
         Catch EX As WebException
             InputBox("", , EX.Message)
             InputBox("", , EX.Status.ToString)
@@ -197,20 +201,21 @@ Public Class frmPluginDownloader
         Dim LocalFile As FileInfo
         With RemoteFiles.Item(lstRemotePlugins.SelectedIndex)
             Try
-                Dim TempString As String = Downloader.DownloadString("http://v1.pluginserver.example/plugins/requireddlls.calculate.php?ForDLL=" & lstRemotePlugins.Text)
+                Dim TempString As String = Downloader.DownloadString("https://v1.pluginserver.example/plugins/requireddlls.calculate.php?ForDLL=" & lstRemotePlugins.Text)
                 If TempString <> "none" Then
                     If MessageBox.Show("Die folgenden Dateien werden von " & lstRemotePlugins.Text & " benötigt: " & TempString.Replace(",", ", ") & ". Wollen Sie sie ebenfalls herunterladen?", "Benötigte Dateien herunterladen?", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
                         Dim Strings As String() = TempString.Split(New Char() {CChar(",")})
 
                         For i As Integer = 0 To Strings.Length - 1
                             If IsInPluginFolder(Strings(i)) AndAlso Not System.IO.File.Exists(Application.StartupPath & "\Plugins\" & Strings(i)) Then
-                                Downloader.DownloadFile("http://v1.pluginserver.example/plugins/" & Strings(i), Application.StartupPath & "\Plugins\" & Strings(i))
+                                Downloader.DownloadFile("https://v1.pluginserver.example/plugins/" & Strings(i), Application.StartupPath & "\Plugins\" & Strings(i))
                                 MessageBox.Show(Strings(i) & " wurde erfolgreich heruntergeladen.")
                             End If
                         Next
                     End If
                 End If
-            Catch
+            Catch ex As System.Exception
+                ErrorOccured(ex)
             End Try
             If Not IsInPluginFolder(.FileName) Then
                 MessageBox.Show("Der Download schlug fehl")

@@ -156,13 +156,13 @@ Public Class frmUpdate
                 Return tli
             End With
 
-        Catch ex As XmlException
+        Catch ex As Exception When TypeOf ex Is XmlException OrElse TypeOf ex Is InvalidCastException
 
             Try
                 xr.Close()
             Catch
             End Try
-            Dim FehlerMeldung As String = New StreamReader(XMLFile).ReadToEnd
+            Dim FehlerMeldung As String = File.ReadAllText(XMLFile)
             If FehlerMeldung = "invalidserial" Or FehlerMeldung = "error" Then
                 tli(0) = FehlerMeldung
                 Return tli
@@ -186,9 +186,9 @@ Public Class frmUpdate
             Application.DoEvents()
             Select Case File
                 Case "PluginDownloader.exe", "X10Interfaces.dll", "X10Receiver.NET.exe"
-                    Downloader.DownloadFile("http://v1.updateserver.example/plugins/" & File, ApplDirInfo.FullName & "\" & File)
+                    Downloader.DownloadFile("https://v1.updateserver.example/plugins/" & File, ApplDirInfo.FullName & "\" & File)
                 Case Else
-                    Downloader.DownloadFile("http://v1.updateserver.example/plugins/" & File, ApplDirInfo.FullName & "\Plugins\" & File)
+                    Downloader.DownloadFile("https://v1.updateserver.example/plugins/" & File, ApplDirInfo.FullName & "\Plugins\" & File)
             End Select
         Next
         Application.DoEvents()

@@ -1,6 +1,8 @@
 ' Stand-in for the update and plug-in server: answers the Updater's requests on 127.0.0.1 from a
 ' folder. The Updater's URLs stay as written; http_proxy=http://127.0.0.1:PORT sends them here, so
-' each request names the full URL.
+' each request names the full URL. An https URL comes as a CONNECT and is answered inside TLS with
+' a self-signed certificate of the two server names, made at start and written to UpdateServer.pem
+' beside the program, for a client to trust.
 '   mono UpdateServer.exe PORT FOLDER
 Imports System.Net
 Imports System.Net.Sockets
@@ -8,6 +10,8 @@ Imports System.Net.Sockets
 Public Module modServer
     Sub Main(ByVal args() As String)
         Dim server As New clsUpdateServer(CInt(args(0)), args(1))
+        IO.File.WriteAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UpdateServer.pem"), "-----BEGIN CERTIFICATE-----" & vbLf &
+            Convert.ToBase64String(server.Certificate.RawData, Base64FormattingOptions.InsertLineBreaks) & vbLf & "-----END CERTIFICATE-----" & vbLf)
         server.Start()
         Console.WriteLine("UpdateServer auf 127.0.0.1:" & args(0) & " für " & args(1))
         Threading.Thread.Sleep(Threading.Timeout.Infinite)
@@ -17,11 +21,25 @@ End Module
 Public Class clsUpdateServer
     Private ReadOnly Listener As TcpListener
     Public ReadOnly Folder As String
+    Public ReadOnly Certificate As System.Security.Cryptography.X509Certificates.X509Certificate2 = MakeCertificate()
 
     Public Sub New(ByVal Port As Integer, ByVal ServedFolder As String)
         Listener = New TcpListener(IPAddress.Loopback, Port)
         Folder = ServedFolder
     End Sub
+
+    ''' <summary>A new key and a self-signed certificate for v1.updateserver.example and v1.pluginserver.example.</summary>
+    Private Shared Function MakeCertificate() As System.Security.Cryptography.X509Certificates.X509Certificate2
+        Dim key As New System.Security.Cryptography.RSACryptoServiceProvider(2048)
+        Dim builder As New Mono.Security.X509.X509CertificateBuilder(3) With {
+            .SerialNumber = Guid.NewGuid().ToByteArray().Take(8).ToArray(), .IssuerName = "CN=UpdateServer", .SubjectName = "CN=UpdateServer",
+            .NotBefore = Date.UtcNow.AddDays(-1), .NotAfter = Date.UtcNow.AddYears(1), .SubjectPublicKey = key, .Hash = "SHA256"}
+        builder.Extensions.Add(New Mono.Security.X509.Extensions.SubjectAltNameExtension(Nothing, {"v1.updateserver.example", "v1.pluginserver.example"}, Nothing, Nothing))
+        Dim store As New Mono.Security.X509.PKCS12 With {.Password = "UpdateServer"}
+        store.AddCertificate(New Mono.Security.X509.X509Certificate(builder.Sign(key)))
+        store.AddPkcs8ShroudedKeyBag(key)
+        Return New System.Security.Cryptography.X509Certificates.X509Certificate2(store.GetBytes(), "UpdateServer")
+    End Function
 
     ''' <summary>Accepts requests on a background thread until Stop.</summary>
     Public Sub Start()
@@ -37,22 +55,44 @@ Public Class clsUpdateServer
     Private Sub AcceptLoop()
         Try
             Do
-                Using client As TcpClient = Listener.AcceptTcpClient(), stream As NetworkStream = client.GetStream()
-                    Dim reader As New IO.StreamReader(stream)
-                    Dim target As String = reader.ReadLine().Split(" "c)(1)
-                    Do While reader.ReadLine() <> ""
-                    Loop
-                    Dim body As Byte() = Answer(New Uri(New Uri("http://localhost/"), target))
-                    Dim head As String = If(body Is Nothing, "HTTP/1.0 404 Not Found", "HTTP/1.0 200 OK") & vbCrLf &
-                        "Content-Length: " & If(body Is Nothing, 0, body.Length) & vbCrLf & "Connection: close" & vbCrLf & vbCrLf
-                    Dim headBytes As Byte() = Text.Encoding.ASCII.GetBytes(head)
-                    stream.Write(headBytes, 0, headBytes.Length)
-                    If body IsNot Nothing Then stream.Write(body, 0, body.Length)
+                Using client As TcpClient = Listener.AcceptTcpClient()
+                    Try
+                        Serve(client.GetStream())
+                    Catch ex As IO.IOException                                  ' a client that does not trust the certificate
+                    Catch ex As System.Security.Authentication.AuthenticationException
+                    End Try
                 End Using
             Loop
         Catch ex As SocketException
         Catch ex As ObjectDisposedException
         End Try
+    End Sub
+
+    ''' <summary>Answers the request on Stream; a CONNECT is answered inside TLS.</summary>
+    Private Sub Serve(ByVal Stream As IO.Stream)
+        Dim reader As New IO.StreamReader(Stream)
+        Dim request() As String = reader.ReadLine().Split(" "c)
+        Do While reader.ReadLine() <> ""
+        Loop
+        Dim url As New Uri(New Uri("http://localhost/"), request(1))
+        If request(0) = "CONNECT" Then
+            Dim established As Byte() = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf)
+            Stream.Write(established, 0, established.Length)
+            Dim tls As New Net.Security.SslStream(Stream)
+            tls.AuthenticateAsServer(Certificate)
+            Stream = tls
+            reader = New IO.StreamReader(Stream)
+            url = New Uri(New Uri("https://" & request(1) & "/"), reader.ReadLine().Split(" "c)(1))
+            Do While reader.ReadLine() <> ""
+            Loop
+        End If
+        Dim body As Byte() = Answer(url)
+        Dim head As String = If(body Is Nothing, "HTTP/1.0 404 Not Found", "HTTP/1.0 200 OK") & vbCrLf &
+            "Content-Length: " & If(body Is Nothing, 0, body.Length) & vbCrLf & "Connection: close" & vbCrLf & vbCrLf
+        Dim headBytes As Byte() = Text.Encoding.ASCII.GetBytes(head)
+        Stream.Write(headBytes, 0, headBytes.Length)
+        If body IsNot Nothing Then Stream.Write(body, 0, body.Length)
+        Stream.Flush()
     End Sub
 
     ''' <summary>The answer to a request, Nothing for 404.</summary>

@@ -70,10 +70,7 @@ Public Class clsUpdateServer
 
     ''' <summary>Answers the request on Stream; a CONNECT is answered inside TLS.</summary>
     Private Sub Serve(ByVal Stream As IO.Stream)
-        Dim reader As New IO.StreamReader(Stream)
-        Dim request() As String = reader.ReadLine().Split(" "c)
-        Do While reader.ReadLine() <> ""
-        Loop
+        Dim request() As String = ReadRequest(Stream)
         Dim url As New Uri(New Uri("http://localhost/"), request(1))
         If request(0) = "CONNECT" Then
             Dim established As Byte() = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 Connection established" & vbCrLf & vbCrLf)
@@ -81,10 +78,7 @@ Public Class clsUpdateServer
             Dim tls As New Net.Security.SslStream(Stream)
             tls.AuthenticateAsServer(Certificate)
             Stream = tls
-            reader = New IO.StreamReader(Stream)
-            url = New Uri(New Uri("https://" & request(1) & "/"), reader.ReadLine().Split(" "c)(1))
-            Do While reader.ReadLine() <> ""
-            Loop
+            url = New Uri(New Uri("https://" & request(1) & "/"), ReadRequest(Stream)(1))
         End If
         Dim body As Byte() = Answer(url)
         Dim head As String = If(body Is Nothing, "HTTP/1.0 404 Not Found", "HTTP/1.0 200 OK") & vbCrLf &
@@ -94,6 +88,15 @@ Public Class clsUpdateServer
         If body IsNot Nothing Then Stream.Write(body, 0, body.Length)
         Stream.Flush()
     End Sub
+
+    ''' <summary>The words of the request line on Stream; the headers after it are skipped.</summary>
+    Private Shared Function ReadRequest(ByVal Stream As IO.Stream) As String()
+        Dim reader As New IO.StreamReader(Stream)
+        Dim request() As String = reader.ReadLine().Split(" "c)
+        Do While reader.ReadLine() <> ""
+        Loop
+        Return request
+    End Function
 
     ''' <summary>The answer to a request, Nothing for 404.</summary>
     Protected Overridable Function Answer(ByVal Url As Uri) As Byte()

@@ -23,17 +23,14 @@ Public Class clsX10DiversesOut
     ''' <returns>Die Datei-8.3-Variante</returns>
     Private Function GetShortFileName(ByVal DateiName As String) As String
         Dim shortpath As String
-        Dim erg As String
-        Dim ret As Object
+        Dim ret As Integer
 
         shortpath = New String(CChar(vbNullChar), 255)
         ret = GetShortPathName(DateiName, shortpath, 255)
         ' GetShortPathName returns the number of characters written, without the terminating null,
         ' so this cuts off the unused null padding. If the call fails it returns 0 and the result
         ' is an empty string.
-        erg = Left$(shortpath, CInt(ret))
-
-        GetShortFileName = erg
+        Return Left$(shortpath, ret)
     End Function
 
     ''' <summary>
@@ -202,18 +199,15 @@ Public Class clsX10DiversesOut
                     If TheAction.AdditionalInformation = "" Then
                         Return False
                     End If
-                    Dim Testcase As String
-                    Dim Result As Boolean
                     Try
                         ' The mask is only tested here: if Format throws, the mask is rejected.
                         ' The formatted text itself is not used.
-                        Testcase = Format(Now, TheAction.AdditionalInformation)
+                        Format(Now, TheAction.AdditionalInformation)
                         TheAction.Description = "Datum und Uhrzeit anzeigen"
-                        Result = True
+                        Return True
                     Catch ex As Exception
                         Return False
                     End Try
-                    Return Result
                 Else
                     Dim Ausgabe As String
                     Ausgabe = InputBox("Bitte geben Sie eine Maske zur Ausgabe der Zeit an, z.B.:" & vbCrLf & _
@@ -237,19 +231,16 @@ Public Class clsX10DiversesOut
                     If Ausgabe = "" Then
                         Return False
                     End If
-                    Dim Testcase As String
-                    Dim Result As Boolean
                     Try
-                        Testcase = Format(Now, Ausgabe)
+                        Format(Now, Ausgabe)
                         TheAction.Description = "Datum und Uhrzeit anzeigen"
                         ' The stored mask is replaced only after the new one has passed the test,
                         ' so cancelling or entering a bad mask keeps the old value.
                         TheAction.AdditionalInformation = Ausgabe
-                        Result = True
+                        Return True
                     Catch ex As Exception
                         Return False
                     End Try
-                    Return Result
                 End If
             Case 5
                 'executeable suchen

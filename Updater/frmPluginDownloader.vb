@@ -11,11 +11,11 @@ Public Class frmPluginDownloader
         Public VPrivate As Integer
     End Structure
     Private LocalFiles As New List(Of FileInfo)
-    Private Directory As New DirectoryInfo(Application.StartupPath & "\Plugins")
+    Private PluginFolder As New DirectoryInfo(Application.StartupPath & "\Plugins")
     Private TempFile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\X10Receiver.NET\Files.info"
     Private Downloader As New System.Net.WebClient
     Private RemoteFiles As New List(Of StrucFileOnServer)
-    Private pr As Boolean
+    Private RestartAsked As Boolean
 
     Private Sub cmdSchließen_Click(sender As System.Object, e As System.EventArgs) Handles cmdSchließen.Click
         If MessageBox.Show("Soll der X10Receiver wieder gestartet werden?", "X10Receiver.NET nun starten?", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.Yes Then
@@ -25,7 +25,7 @@ Public Class frmPluginDownloader
                 Process.Start(Application.StartupPath & "\X10Receiver.NET.exe")
             End If
         End If
-        pr = True
+        RestartAsked = True
         Me.Close()
     End Sub
 
@@ -35,7 +35,7 @@ Public Class frmPluginDownloader
         LocalFiles.Clear()
         lstLocalPlugins.Items.Clear()
         Try
-            LocalFiles.AddRange(Directory.GetFiles("*.dll", SearchOption.TopDirectoryOnly))
+            LocalFiles.AddRange(PluginFolder.GetFiles("*.dll", SearchOption.TopDirectoryOnly))
             For i As Integer = 0 To LocalFiles.Count - 1
                 If LocalFiles.Item(i).Exists And LocalFiles.Item(i).Name <> "Interop.X10.dll" And LocalFiles.Item(i).Name <> "X10Interfaces.dll" Then
                     lstLocalPlugins.Items.Add(LocalFiles.Item(i).Name)
@@ -112,7 +112,6 @@ Public Class frmPluginDownloader
         If lstLocalPlugins.SelectedIndex = -1 Then Exit Sub
         lblStatus.Text = "Lösche " & lstLocalPlugins.Text
         If MessageBox.Show("Wollen Sie das lokale Plugin """ & lstLocalPlugins.Text & """ wirklich löschen?", "Wirklich löschen?", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-            Dim TempString As String = LocalFiles.Item(lstLocalPlugins.SelectedIndex).Name.ToUpper
             LocalFiles.Item(lstLocalPlugins.SelectedIndex).Delete()
             LocalFiles.RemoveAt(lstLocalPlugins.SelectedIndex)
             lstLocalPlugins.Items.RemoveAt(lstLocalPlugins.SelectedIndex)
@@ -124,8 +123,8 @@ Public Class frmPluginDownloader
 
     End Sub
 
-    Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        If pr = False Then
+    Private Sub frmPluginDownloader_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        If RestartAsked = False Then
             If MessageBox.Show("Soll der X10Receiver wieder gestartet werden?", "X10Receiver.NET nun starten?", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = System.Windows.Forms.DialogResult.Yes Then
                 If Application.StartupPath.EndsWith("\") Then
                     Process.Start(Application.StartupPath & "X10Receiver.NET.exe")
@@ -136,7 +135,7 @@ Public Class frmPluginDownloader
         End If
     End Sub
 
-    Private Sub frmMain_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmPluginDownloader_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
         Me.Show()
         GetLocalFiles()
@@ -201,15 +200,15 @@ Public Class frmPluginDownloader
         Dim LocalFile As FileInfo
         With RemoteFiles.Item(lstRemotePlugins.SelectedIndex)
             Try
-                Dim TempString As String = Downloader.DownloadString("https://v1.pluginserver.example/plugins/requireddlls.calculate.php?ForDLL=" & lstRemotePlugins.Text)
-                If TempString <> "none" Then
-                    If MessageBox.Show("Die folgenden Dateien werden von " & lstRemotePlugins.Text & " benötigt: " & TempString.Replace(",", ", ") & ". Wollen Sie sie ebenfalls herunterladen?", "Benötigte Dateien herunterladen?", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
-                        Dim Strings As String() = TempString.Split(New Char() {CChar(",")})
+                Dim RequiredFiles As String = Downloader.DownloadString("https://v1.pluginserver.example/plugins/requireddlls.calculate.php?ForDLL=" & lstRemotePlugins.Text)
+                If RequiredFiles <> "none" Then
+                    If MessageBox.Show("Die folgenden Dateien werden von " & lstRemotePlugins.Text & " benötigt: " & RequiredFiles.Replace(",", ", ") & ". Wollen Sie sie ebenfalls herunterladen?", "Benötigte Dateien herunterladen?", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
+                        Dim FileNames As String() = RequiredFiles.Split(","c)
 
-                        For i As Integer = 0 To Strings.Length - 1
-                            If IsInPluginFolder(Strings(i)) AndAlso Not System.IO.File.Exists(Application.StartupPath & "\Plugins\" & Strings(i)) Then
-                                Downloader.DownloadFile("https://v1.pluginserver.example/plugins/" & Strings(i), Application.StartupPath & "\Plugins\" & Strings(i))
-                                MessageBox.Show(Strings(i) & " wurde erfolgreich heruntergeladen.")
+                        For i As Integer = 0 To FileNames.Length - 1
+                            If IsInPluginFolder(FileNames(i)) AndAlso Not System.IO.File.Exists(Application.StartupPath & "\Plugins\" & FileNames(i)) Then
+                                Downloader.DownloadFile("https://v1.pluginserver.example/plugins/" & FileNames(i), Application.StartupPath & "\Plugins\" & FileNames(i))
+                                MessageBox.Show(FileNames(i) & " wurde erfolgreich heruntergeladen.")
                             End If
                         Next
                     End If

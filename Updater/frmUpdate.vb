@@ -112,7 +112,7 @@ Public Class frmUpdate
         If Not File.Exists(XMLFile) Then tli(0) = "downloaderror" : Return tli
         Dim xr As New XmlTextReader(XMLFile)
         Dim fn As String
-        Dim newVer As FileVersionInfo
+        Dim localVer As FileVersionInfo
         Dim major, minor, build, privat As Integer
         Try
             With xr
@@ -120,31 +120,31 @@ Public Class frmUpdate
                     If .NodeType = XmlNodeType.Element AndAlso .Name = "File" Then
                         fn = .GetAttribute("Filename")
                         If fvi.ContainsKey(fn) Then
-                            newVer = fvi(fn)
+                            localVer = fvi(fn)
                             major = CType(.GetAttribute("Major"), Integer)
                             minor = CType(.GetAttribute("Minor"), Integer)
                             build = CType(.GetAttribute("Build"), Integer)
                             privat = CType(.GetAttribute("Private"), Integer)
                             If Not tli.Contains(fn) Then
-                                If major > newVer.FileMajorPart Then
+                                If major > localVer.FileMajorPart Then
                                     tli.Add(fn)
                                     Continue Do
                                 End If
-                                If minor > newVer.FileMinorPart And _
-                                major = newVer.FileMajorPart Then
+                                If minor > localVer.FileMinorPart And _
+                                major = localVer.FileMajorPart Then
                                     tli.Add(fn)
                                     Continue Do
                                 End If
-                                If build > newVer.FileBuildPart And _
-                                major = newVer.FileMajorPart And _
-                                minor = newVer.FileMinorPart Then
+                                If build > localVer.FileBuildPart And _
+                                major = localVer.FileMajorPart And _
+                                minor = localVer.FileMinorPart Then
                                     tli.Add(fn)
                                     Continue Do
                                 End If
-                                If privat > newVer.FilePrivatePart And _
-                                major = newVer.FileMajorPart And _
-                                minor = newVer.FileMinorPart And _
-                                build = newVer.FileBuildPart Then
+                                If privat > localVer.FilePrivatePart And _
+                                major = localVer.FileMajorPart And _
+                                minor = localVer.FileMinorPart And _
+                                build = localVer.FileBuildPart Then
                                     tli.Add(fn)
                                     Continue Do
                                 End If

@@ -78,7 +78,7 @@ Module modUpdater
 
     Private Sub DoCopy()
         Try
-            Dim sProgramSource As String = ProgramFolder & "\"
+            Dim sProgramTarget As String = ProgramFolder & "\"
             Dim sSource As String = SettingsFolder & "\Update\"
             ' The Update folder under the settings folder takes precedence over one beside the
             ' program.
@@ -89,15 +89,15 @@ Module modUpdater
                 End If
             End If
             For Each f As String In IO.Directory.GetFiles(sSource, "*", IO.SearchOption.TopDirectoryOnly)
-                Dim fx As String = sProgramSource & IO.Path.GetFileName(f)
+                Dim sTargetFile As String = sProgramTarget & IO.Path.GetFileName(f)
                 ' File.Move throws if the destination exists, so an older copy is removed first
                 ' and the downloaded file replaces it.
-                If IO.File.Exists(fx) Then
-                    IO.File.Delete(fx)
+                If IO.File.Exists(sTargetFile) Then
+                    IO.File.Delete(sTargetFile)
                 End If
-                IO.File.Move(f, fx)
+                IO.File.Move(f, sTargetFile)
             Next
-            sProgramSource &= "Plugins\"
+            sProgramTarget &= "Plugins\"
             sSource &= "Plugins\"
             If Not IO.Directory.Exists(sSource) Then
                 ' "...\Update\Plugins\" trimmed and cut back gives "...\Update". This
@@ -106,15 +106,15 @@ Module modUpdater
                 IO.Directory.Delete(IO.Path.GetDirectoryName(sSource.TrimEnd("\"c)))
                 Return
             End If
-            If Not IO.Directory.Exists(sProgramSource) Then
-                IO.Directory.CreateDirectory(sProgramSource)
+            If Not IO.Directory.Exists(sProgramTarget) Then
+                IO.Directory.CreateDirectory(sProgramTarget)
             End If
             For Each f As String In IO.Directory.GetFiles(sSource, "*", IO.SearchOption.TopDirectoryOnly)
-                Dim fx As String = sProgramSource & IO.Path.GetFileName(f)
-                If IO.File.Exists(fx) Then
-                    IO.File.Delete(fx)
+                Dim sTargetFile As String = sProgramTarget & IO.Path.GetFileName(f)
+                If IO.File.Exists(sTargetFile) Then
+                    IO.File.Delete(sTargetFile)
                 End If
-                IO.File.Move(f, fx)
+                IO.File.Move(f, sTargetFile)
             Next
             IO.Directory.Delete(IO.Path.GetDirectoryName(sSource.TrimEnd("\"c)), True)
         Catch ex As Exception
@@ -124,20 +124,20 @@ Module modUpdater
 
     Private Sub DoCopy2()
         Try
-            Dim sProgramSource As String = ProgramFolder & "\Plugins\"
+            Dim sProgramTarget As String = ProgramFolder & "\Plugins\"
             Dim sSource As String = SettingsFolder & "\Update\Plugins\"
             If Not IO.Directory.Exists(sSource) Then
                 Return
             End If
-            If Not IO.Directory.Exists(sProgramSource) Then
-                IO.Directory.CreateDirectory(sProgramSource)
+            If Not IO.Directory.Exists(sProgramTarget) Then
+                IO.Directory.CreateDirectory(sProgramTarget)
             End If
             For Each f As String In IO.Directory.GetFiles(sSource, "*", IO.SearchOption.TopDirectoryOnly)
-                Dim fx As String = sProgramSource & IO.Path.GetFileName(f)
+                Dim sTargetFile As String = sProgramTarget & IO.Path.GetFileName(f)
                 ' Unlike DoCopy, existing plugins are kept. Skipped files are discarded with the
                 ' recursive delete of the Update folder.
-                If Not IO.File.Exists(fx) Then
-                    IO.File.Move(f, fx)
+                If Not IO.File.Exists(sTargetFile) Then
+                    IO.File.Move(f, sTargetFile)
                 End If
             Next
             IO.Directory.Delete(SettingsFolder & "\Update", True)
@@ -198,14 +198,14 @@ Module modUpdater
     End Function
 
     Private Sub DoDeletion()
-        Dim sFileOf As String = SettingsFolder & "\ToDelete.info"
-        If Not IO.File.Exists(sFileOf) Then
+        Dim sListFile As String = SettingsFolder & "\ToDelete.info"
+        If Not IO.File.Exists(sListFile) Then
             Return
         End If
         ' GetFullPath resolves any ".." in a listed name, so the StartsWith check deletes only
         ' files inside the Plugins folder.
         Dim sPluginFolder As String = IO.Path.GetFullPath(ProgramFolder & "\Plugins\")
-        Dim oSR As New IO.StreamReader(sFileOf)
+        Dim oSR As New IO.StreamReader(sListFile)
         ' At least one line is read before EndOfStream is checked. On an empty list ReadLine gives
         ' Nothing, the target becomes the Plugins folder itself, and File.Exists is false for a
         ' folder.
@@ -221,7 +221,7 @@ Module modUpdater
         oSR.Close()
         ' The list is deleted once it has been processed, so the same names are not deleted again
         ' on a later run.
-        IO.File.Delete(sFileOf)
+        IO.File.Delete(sListFile)
     End Sub
 
 End Module

@@ -39,14 +39,14 @@ Public Class clsGRExtensions
                     Info.Show(EnumInfowichtigkeit.Normal, "Keine Definitionslisten vorhanden")
                     Exit Sub
                 End If
-                Dim nms(defs.Length - 1) As String
-                For cd As Integer = 0 To defs.Length - 1
-                    nms(cd) = Path.GetFileName(defs(cd))
+                Dim Names(defs.Length - 1) As String
+                For i As Integer = 0 To defs.Length - 1
+                    Names(i) = Path.GetFileName(defs(i))
                 Next
                 ' The menu reports the chosen index to OpenDefList, which lists the folder again.
-                Dim xForm As New frmOSMenu(nms, Color.Green, Color.LightGreen, AddressOf OpenDefList, Nothing)
+                Dim xForm As New frmOSMenu(Names, Color.Green, Color.LightGreen, AddressOf OpenDefList, Nothing)
             Case 2
-                Dim Tastatur As New clsSMSTastatur(IIf(AdditionalInformation = "1", True, False))
+                Dim Tastatur As New clsSMSTastatur(AdditionalInformation = "1")
                 Tastatur.Start()
         End Select
     End Sub

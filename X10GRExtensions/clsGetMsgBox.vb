@@ -14,14 +14,14 @@ Public Class clsGetMsgBox
     Private xIcon As MessageBoxIcon
 
     Private Cancelled As Boolean
-    Private ResDel As delMsgBoxResult
+    Private delResult As delMsgBoxResult
 
     Public Shared Sub GetMsgBox(ByVal Message As String, ByVal Title As String, ByVal Buttons As MessageBoxButtons, ByVal Icon As MessageBoxIcon, ByRef ResultDelegate As delMsgBoxResult)
-        Dim MsgBoxDings As New clsGetMsgBox
-        With MsgBoxDings
-            .mMyRemote = X10GenericRemote.clsGenericRemote.AutoSetAltController(MsgBoxDings)
+        Dim mGetMsgBox As New clsGetMsgBox
+        With mGetMsgBox
+            .mMyRemote = X10GenericRemote.clsGenericRemote.AutoSetAltController(mGetMsgBox)
             If .mMyRemote = -1 Then Exit Sub
-            .ResDel = ResultDelegate
+            .delResult = ResultDelegate
             .xMessage = Message
             .xTitle = Title
             .xButtons = Buttons
@@ -41,7 +41,7 @@ Public Class clsGetMsgBox
         If Not Cancelled Then
             ' Reached only when the box was closed directly, not by the remote.
             X10GenericRemote.clsGenericRemote.AutoRemoveAltController(Me, mMyRemote)
-            ResDel.Invoke(mRes)
+            delResult.Invoke(mRes)
         End If
     End Sub
 
@@ -119,12 +119,12 @@ Public Class clsGetMsgBox
         ' Must be set before Enter is sent, or ExMsg would deliver the box's own result as well.
         Cancelled = True
         SetForegroundWindow(winX)
-        ' 13 is VK_RETURN; flag 2 is KEYEVENTF_KEYUP. Enter triggers the box's default button, but
-        ' the caller receives mRes.
-        keybd_event(13, 0, 0, 0)
-        keybd_event(13, 0, 2, 0)
+        ' Flag 2 is KEYEVENTF_KEYUP. Enter triggers the box's default button, but the caller receives
+        ' mRes.
+        keybd_event(Keys.Enter, 0, 0, 0)
+        keybd_event(Keys.Enter, 0, 2, 0)
         Application.DoEvents()
-        ResDel.Invoke(mRes)
+        delResult.Invoke(mRes)
         X10GenericRemote.clsGenericRemote.AutoRemoveAltController(Me, mMyRemote)
         Return True
     End Function

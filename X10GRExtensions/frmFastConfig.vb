@@ -119,10 +119,10 @@ Public Class frmFastConfig
         ' One slot per plugin, for example Count 3 gives indices 0 to 2. With no plugins the array
         ' is empty.
         ReDim PluginIDs(OutputPlugins.Count - 1)
-        Dim tmpInt As Integer
+        Dim Index As Integer
         For Each PI As X10Interfaces.IOutput In OutputPlugins
-            PluginIDs(tmpInt) = PI.PluginID
-            tmpInt += 1
+            PluginIDs(Index) = PI.PluginID
+            Index += 1
         Next
     End Sub
 

@@ -4,7 +4,7 @@ Imports X10Interfaces
 Public Class frmGetNumber
     Implements IAlternativeRemoteHandler
     Private delResult As delIntegerResult
-    Private mMyRemote As Object
+    Private mMyRemote As Integer
     ''' <summary>
     ''' Opens the dialog without blocking and returns at once. The result reaches the caller only
     ''' through ResultDelegate, and only when OK succeeds.
@@ -30,18 +30,18 @@ Public Class frmGetNumber
             Info.Show(EnumInfowichtigkeit.Wichtig, "Bitte eine Zahl eingeben oder Delete drücken")
             txtNumber.Text = ""
         Else
-            Dim RGetNumber As Integer
+            Dim Number As Integer
             ' CInt throws above Integer range; for example "3000000000" exceeds 2147483647, so a
             ' message is shown, the delegate is not called and the remote stays with the dialog.
             Try
-                RGetNumber = CInt(txtNumber.Text)
+                Number = CInt(txtNumber.Text)
             Catch
                 MessageBox.Show("Zu lange Zahl!")
                 Exit Sub
             End Try
             clsGenericRemote.AutoRemoveAltController(Me, mMyRemote)
             ' The caller gets the value before the form closes.
-            delResult(RGetNumber)
+            delResult(Number)
             DialogResult = Windows.Forms.DialogResult.OK
             Me.Close()
 

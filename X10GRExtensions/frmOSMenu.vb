@@ -183,16 +183,15 @@ Public Class frmOSMenu
                 SelNext()
             Case Windows.Forms.Keys.Up, Windows.Forms.Keys.Left
                 SelPrev()
-            ' Digits 1 to 9 map to indexes 0 to 8 (D1 is 49, NumPad1 is 97), and 0 maps to index
-            ' 9, the tenth entry.
+            ' Digits 1 to 9 map to indexes 0 to 8, and 0 maps to index 9, the tenth entry.
             Case Windows.Forms.Keys.D0, Windows.Forms.Keys.NumPad0
                 SetSelInd(9)
                 CloseMe(SelInd)
             Case Windows.Forms.Keys.D1 To Windows.Forms.Keys.D9
-                SetSelInd(e.KeyCode - 49)
+                SetSelInd(e.KeyCode - Windows.Forms.Keys.D1)
                 CloseMe(SelInd)
             Case Windows.Forms.Keys.NumPad1 To Windows.Forms.Keys.NumPad9
-                SetSelInd(e.KeyCode - 97)
+                SetSelInd(e.KeyCode - Windows.Forms.Keys.NumPad1)
                 CloseMe(SelInd)
             Case Windows.Forms.Keys.Enter
                 CloseMe(SelInd)
@@ -220,9 +219,9 @@ Public Class frmOSMenu
                 CloseMe(SelInd)
             Case Else
                 ' A number button n selects index n-1; -1 means the button is not a number.
-                Dim connumber As Integer = modExtraFunctions.GetNumberFromButton(xButton)
-                If connumber <> -1 Then
-                    SetSelInd(connumber - 1)
+                Dim ButtonNumber As Integer = modExtraFunctions.GetNumberFromButton(xButton)
+                If ButtonNumber <> -1 Then
+                    SetSelInd(ButtonNumber - 1)
                     CloseMe(SelInd)
                 Else
                     Return Not clsGenericRemote.DefinitionsAreAlwaysActive
@@ -267,9 +266,9 @@ Public Class clsOSMenu : Implements IOutputHandling
         TheActions = ActionList
         ' The text colour comes before the first "&" and the highlight after it. A string without
         ' "&" makes Substring throw.
-        Dim locCategSep As Integer = AdditionalInformation.IndexOf("&")
+        Dim SepPos As Integer = AdditionalInformation.IndexOf("&")
         ' The form is not kept here; it reports back only through EntryChosen or Deact.
-        Dim TheMenu As New frmOSMenu(EntryList, System.Drawing.Color.FromArgb(AdditionalInformation.Substring(0, locCategSep)), System.Drawing.Color.FromArgb(AdditionalInformation.Substring(locCategSep + 1)), AddressOf Me.EntryChosen, AddressOf Deact)
+        Dim TheMenu As New frmOSMenu(EntryList, System.Drawing.Color.FromArgb(AdditionalInformation.Substring(0, SepPos)), System.Drawing.Color.FromArgb(AdditionalInformation.Substring(SepPos + 1)), AddressOf Me.EntryChosen, AddressOf Deact)
         Return True
     End Function
 

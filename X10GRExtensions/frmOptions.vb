@@ -37,15 +37,15 @@ Public Class frmOptions
     ''' Becomes True only after Load has set the stored value, so that initial assignment is not
     ''' written back.
     ''' </summary>
-    Private pr As Boolean
+    Private Loaded As Boolean
     Private Sub frmOptions_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         ' The default is 750 ms. Assigning a value outside the control's 1–10000 range throws.
         numSMSTastaturReleaseTime.Value = CInt(Settings.GetSettingWithDefault("SMSTastaturReleaseTime", "750"))
-        pr = True
+        Loaded = True
     End Sub
 
     Private Sub numSMSTastaturReleaseTime_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles numSMSTastaturReleaseTime.ValueChanged
         ' Every change is saved at once, with no separate confirm step.
-        If pr Then Settings.Setting("SMSTastaturReleaseTime") = numSMSTastaturReleaseTime.Value
+        If Loaded Then Settings.Setting("SMSTastaturReleaseTime") = numSMSTastaturReleaseTime.Value
     End Sub
 End Class

@@ -123,14 +123,14 @@ Public Class clsSMSTastatur
                 keybd_event(Windows.Forms.Keys.Down, 0, 0, 0) : keybd_event(Windows.Forms.Keys.Down, 0, KEYEVENTF_KEYUP, 0)
 
             Case Else
-                Dim tmp As Integer = GetNumberFromButton(xButton)
+                Dim Digit As Integer = GetNumberFromButton(xButton)
                 ' Buttons with no digit are not typed but passed on silently. The return value then
                 ' follows DefinitionsAreAlwaysActive instead of being True.
-                If tmp = -1 Then
+                If Digit = -1 Then
                     Return Not clsGenericRemote.DefinitionsAreAlwaysActive
                 End If
                 If AktTaste = -1 Then
-                    AktTaste = tmp
+                    AktTaste = Digit
                     AktBuchstaben = Buchstaben(AktTaste)
                     AktIndex = 0
                     ' The enum converts to Boolean, so both EinmalAn and ImmerAn show uppercase.
@@ -140,7 +140,7 @@ Public Class clsSMSTastatur
                         Info.Show(EnumInfowichtigkeit.Hinweis_nicht_ablesbar, AktBuchstaben.Chars(AktIndex), False, True)
                     End If
                     tmrTimeOut.Start()
-                ElseIf AktTaste = tmp Then
+                ElseIf AktTaste = Digit Then
                     AktIndex += 1
                     ' Wraps to the first character. "ghi4" has length 4, so the fifth press shows
                     ' 'g' again.
@@ -158,7 +158,7 @@ Public Class clsSMSTastatur
                     tmrTimeOut.Stop()
                     AktKeysSenden()
 
-                    AktTaste = tmp
+                    AktTaste = Digit
                     AktBuchstaben = Buchstaben(AktTaste)
                     AktIndex = 0
                     '' Große Buchstaben überprüfen...
